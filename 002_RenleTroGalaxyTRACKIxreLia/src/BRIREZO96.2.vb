@@ -19,6 +19,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         SingleItem = 0
         Grouping = 1
         Pallet = 2
+        Taggant = SingleItem    ' a spa's own tag, written by Initialize Spa Tag
         _Reserved_3 = 3
         _Reserved_4 = 4
         _Reserved_5 = 5
@@ -132,7 +133,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
     Protected Friend Sub New(ByVal Gen2PC As UInt16, ByVal EPCData() As UInt16)
         Dim afiValue As Byte = Functions.GetAFIFromPC(Gen2PC)
         ' Only filters 0 to 2 are accepted from raw tag data; reserved values 3 to 7 throw.
-        Select Case afiValue
+        Select Case afiValue Xor AFI_LOCKED_PRIVACY_ON
             Case FilterValues.SingleItem, FilterValues.Grouping, FilterValues.Pallet
                 ' OK
             Case Else
@@ -245,17 +246,15 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
 
     Public ReadOnly Property UniqueData() As String
         Get
-            ' MfrDate is formatted with DateTime's default current-culture format, not
-            ' MfrDateFormat.
-            Return String.Format("{0}.{1}", Me.MfrDate, Me.SerialNumber)
+            Return String.Format("{0}.{1}", Me.MfrDate.ToString(MfrDateFormat, Globalization.CultureInfo.InvariantCulture), Me.SerialNumber)
         End Get
     End Property
 #End Region  ' Properties: Convenience
 
 #Region " Methods "
     Public Overrides Function GetEncodingString() As String
-        ' The filter prints as its enum name, e.g. SingleItem, not as a digit.
-        Return String.Format("{0}.{1}", Me.FilterValue, Me.UniqueData)
+        ' The tag URI body: filter digit, date and serial, as UriRegexPatternTagBody reads them.
+        Return String.Format("{0}.{1}", CByte(Me.FilterValue), Me.UniqueData)
     End Function
 
     Public Function GetDisplayString() As String
@@ -577,9 +576,8 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         Else
 
             index = 0
-            ' A numeric-only serial still stores MinSerialAlphaCodeValue in the alpha-code
-            ' bits.
-            ich = CByte(MinSerialAlphaCodeValue)
+            ' A numeric-only serial stores 0 in the alpha-code bits.
+            ich = 0
         End If
         Dim num As UInt64
         Dim parseSuccess As Boolean = CByte(0)
@@ -616,16 +614,16 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
 
         ' range test
         ' serial numeric value can be 1-2 or 1-7 digits
-        Dim ich As Byte = CType((EncodedSerialNumber >> BRIREZO96.SerialNumericValueNumBits) And BRIREZO96.MfrDate_YearMask, Byte) ' works since ULng up to 2^Num-1 Byte.MaxValue
+        Dim ich As Byte = CType((EncodedSerialNumber >> BRIREZO96.SerialNumericValueNumBits) And &HFF, Byte) ' works since ULng up to 2^Num-1 Byte.MaxValue
         Dim ch As Char = ChrW(ich)
         Dim lSerialNumeric As UInt64 = (EncodedSerialNumber And SerialNumericMask)
         If Char.IsLetter(ch) Then
 
             If ich < MinSerialAlphaCodeValue Or MaxSerialAlphaCodeValue < ich Then Ok = False
-            If lSerialNumeric < MinSerialNumericValue Or MaxSerialNumericOnlyValue < lSerialNumeric Then Ok = False
+            If lSerialNumeric < MinSerialNumericValue Or MaxSerialNumericValue < lSerialNumeric Then Ok = False
         Else
 
-            If lSerialNumeric < MinSerialNumericValue Or MaxSerialNumericValue < lSerialNumeric Then Ok = False
+            If lSerialNumeric < MinSerialNumericOnlyValue Or MaxSerialNumericOnlyValue < lSerialNumeric Then Ok = False
         End If
 
         Return Ok
@@ -635,8 +633,8 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
     ''' <remarks>Needed to create delegate for DecodeSerialNumber</remarks>
     Protected Shared Function DecodeSerialNumber(ByVal EncodedSerialNumber As UInt64) As String
         Dim SerialNumber As String
-        Dim ICh As Byte = CByte((EncodedSerialNumber >> BRIREZO96.SerialNumericValueNumBits) And BRIREZO96.MfrDate_YearMask) ' works since ULng up to 2^Num-1 Byte.MaxValue
-        Dim isAlpha As Boolean = ((ICh = 0) = 1)
+        Dim ICh As Byte = CByte((EncodedSerialNumber >> BRIREZO96.SerialNumericValueNumBits) And &HFF) ' works since ULng up to 2^Num-1 Byte.MaxValue
+        Dim isAlpha As Boolean = (ICh <> 0)
         Dim SerialNumeric As UInt64 = (EncodedSerialNumber And SerialNumericMask)
         If isAlpha Then
             If ICh < Asc("A"c) Or Asc("Z"c) < ICh Then
