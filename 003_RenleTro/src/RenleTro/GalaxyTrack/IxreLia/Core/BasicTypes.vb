@@ -78,9 +78,9 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 		''' <remarks>For common BO.IsError</remarks>
 		Public ReadOnly Property IsError() As Boolean
 			Get
-				' Only the exact Err code counts. Other codes that are not NoErr still return
-				' False.
-				Return (ErrCode = ErrorCode.Err) = True
+				' Every code but NoErr counts, including the codes set on this side when no reply
+				' came.
+				Return (ErrCode <> ErrorCode.NoErr) = True
 			End Get
 		End Property
 

@@ -7,6 +7,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 				 [Namespace]:="http://schemas.datacontract.org/2004/07/RenleTro.GalaxyTrack.IxreLia.Core")> _
 Public Enum FramingStatus
 	None = 255
+	NotFramed = 0
 	Ready = 1
 	Building = 15
 	Complete = 254

@@ -39,7 +39,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         <Serializable, XmlTypeAttribute(TypeName:="TagObservation.ObservationType", [Namespace]:="http://schemas.datacontract.org/2004/07/RenleTro.GalaxyTrack.IxreLia.Core")>
         Public Enum ObservationType
             ''' <summary>
-            ''' Members take implicit values 0 to 17 in declaration order, so inserting one
+            ''' Members take implicit values 0 to 18 in declaration order, so inserting one
             ''' renumbers every member after it. Unknown is 0, which is the value a new observation
             ''' starts with.
             ''' </summary>
@@ -61,6 +61,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
             LineExit
             ProductionExit
             Shipping
+            sgtin396
         End Enum
 
 #End Region
@@ -312,6 +313,8 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                     Return "Production Exit"
                 Case ObservationType.Shipping
                     Return "Shipping"
+                Case ObservationType.sgtin396
+                    Return "sgtin396"
                 ' This covers Unknown and any integer that is not a defined member of the enum.
                 Case Else
                     Return "Unknown"
@@ -373,6 +376,8 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                     ObsType = ObservationType.ProductionExit
                 Case "Shipping"
                     ObsType = ObservationType.Shipping
+                Case "sgtin396"
+                    ObsType = ObservationType.sgtin396
                 Case Else
                     ObsType = ObservationType.Unknown
             End Select
