@@ -178,6 +178,7 @@ Namespace GalaxyTrack_Mobile
                         Loop
                     End Using
                 End Using
+                Return True
             Catch ex As Exception
                 ' After an error, the queue keeps the rows read before the failure.
                 AppLogger.LogMsg(LogLevel.Error, "Exception Selecting UnpostedObservation:'{0}'", ex.Message)

@@ -50,7 +50,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
         Private ReadOnly m_DoDisconnect As New ManualResetEvent(False)
 
-        Private m_SpoolManager As SpoolMgr
+        Private m_SpoolManager As TagObservationStore
 
         Public Sub New(ByVal CoreUri As Uri, ByVal SerialNumber As String)
 
@@ -68,7 +68,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                 Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(m_PathName)
             End If
 
-            m_SpoolManager = New SpoolMgr(m_PathName)
+            m_SpoolManager = New TagObservationStore(m_PathName)
 
         End Sub
 
@@ -118,7 +118,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
         Public ReadOnly Property TagObservationCount() As Integer
             Get
-                Return m_SpoolManager.ObservationCount
+                Return m_SpoolManager.Size
             End Get
         End Property
 
@@ -238,7 +238,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
             m_LastConnectTime = DateTime.Now
             ' Marks the last disconnect as five minutes back.
             m_LastDisconnectTime = DateTime.Now.Subtract(New TimeSpan(0, 5, 0))
-            m_SpoolManager.ValidateSpools()
+            m_SpoolManager.Open()
 
             ' Any of these being set ends the idle wait at the end of a pass early.
             Dim WaitHandleList() As WaitHandle = New WaitHandle() { _
@@ -350,15 +350,15 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                 ' NumFailedTries counts every attempt, successful or not, so a
                                 ' pass sends at most 101 observations.
                                 While Not m_SpoolManager.AllObsStored AndAlso NumFailedTries <= 100
-                                    If m_SpoolManager.PeekOldestObservation(ObsToStore) Then
+                                    If m_SpoolManager.Next(ObsToStore) Then
                                         NumFailedTries += 1
                                         Dim reply As CoreResponse = Nothing
                                         If StoreTagObservation(ObsToStore, reply) Then
                                             ' An observation leaves the spool only after the
                                             ' server accepted it; a failed one stays at the head
                                             ' for the next pass.
-                                            m_SpoolManager.RemoveOldestObservation(ObsToStore.IdentKey)
-                                            RaiseEvent TagObservationSent(Me, m_SpoolManager.ObservationCount)
+                                            m_SpoolManager.Remove(ObsToStore.IdentKey)
+                                            RaiseEvent TagObservationSent(Me, m_SpoolManager.Size)
                                         End If
                                     End If
                                 End While
@@ -371,7 +371,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                     ' of the queue.
                                     If StoreTagObservation(m_Observations.Peek(), reply) Then
                                         m_Observations.Dequeue()
-                                        RaiseEvent TagObservationSent(Me, m_SpoolManager.ObservationCount)
+                                        RaiseEvent TagObservationSent(Me, m_SpoolManager.Size)
                                     End If
                                 End While
 
@@ -433,9 +433,9 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         Private Function StoreObservationsToSpool(ByVal MaxCount As Integer) As Integer
             Dim t As Integer = 0
             While Not m_Observations.IsEmpty AndAlso t <= MaxCount
-                m_SpoolManager.AddObservation(m_Observations.Dequeue())
+                m_SpoolManager.Add(m_Observations.Dequeue())
                 t += 1
-                RaiseEvent TagObservationStored(Me, m_SpoolManager.ObservationCount)
+                RaiseEvent TagObservationStored(Me, m_SpoolManager.Size)
             End While
             Return t
         End Function

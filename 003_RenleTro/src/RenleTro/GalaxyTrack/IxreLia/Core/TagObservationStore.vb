@@ -21,7 +21,7 @@ Friend NotInheritable Class TagObservationStore
     ''' before it, without naming them. Its values must stay in exactly this column order.
     ''' </summary>
     Private Const TagObservationLogSchema As String = "CREATE TABLE TagObservationLog ( Timestamp datetime NOT NULL, TagId nvarchar(60) NOT NULL, StationName nvarchar(20) NOT NULL, ReaderId int NOT NULL, Antenna int NOT NULL, ObsType" & _
-                " nchar(1) NOT NULL, ErrorCode int NULL, Code1 nvarchar(30) NULL, DeviceSerialNumber nvarchar(50) NULL, IdentKey int IDENTITY(1,1) PRIMARY KEY )"
+                " nvarchar(20) NOT NULL, ErrorCode int NULL, Code1 nvarchar(30) NULL, DeviceSerialNumber nvarchar(50) NULL, IdentKey int IDENTITY(1,1) PRIMARY KEY )"
 
 #End Region
 
@@ -56,6 +56,13 @@ Friend NotInheritable Class TagObservationStore
     Public ReadOnly Property Size() As Integer
         Get
             Return Me.m_obs_count
+        End Get
+    End Property
+
+    ''' <summary>True when nothing is left in the store (or it could not be opened).</summary>
+    Public ReadOnly Property AllObsStored() As Boolean
+        Get
+            Return Me.m_obs_count <= 0
         End Get
     End Property
 
@@ -419,7 +426,7 @@ Friend NotInheritable Class TagObservationStore
                             tagObs.StationName = SqlCeConnectionManager.GetStringValue(reader("StationName"), "")
                             tagObs.ReaderId = SqlCeConnectionManager.GetIntegerValue(reader("ReaderId"), -1)
                             tagObs.Antenna = SqlCeConnectionManager.GetIntegerValue(reader("Antenna"), -1)
-                            tagObs.SetObsType(CType(reader("ObsType"), Char))
+                            tagObs.SetObsType(SqlCeConnectionManager.GetStringValue(reader("ObsType"), ""))
 
                             tagObs.ErrorCode = SqlCeConnectionManager.GetIntegerValue(reader("ErrorCode"), -1)
                             tagObs.Code1 = SqlCeConnectionManager.GetStringValue(reader("Code1"), "")
