@@ -1952,7 +1952,7 @@ Namespace GalaxyTrack_Mobile
             ' Specs use fixed ids, so every stage deletes all specs before adding new ones under
             ' those ids. This ROSpec runs its AISpec for 25000 ms, and AccessSpec 301 reads the
             ' tag's TID.
-            Me.mROSpec = Me.BuildROSpec(209, 25000, CBool(0))
+            Me.mROSpec = Me.BuildROSpec(301, 25000, CBool(0))
             Me.mASpec = Me.BuildReadTIDAccessSpec(301, Me.mWriteTagReq.AntennaId, Me.mROSpec.ROSpecID)
             ' The ROSpec is added before the AccessSpec that names its id. The AccessSpec is
             ' enabled before the ROSpec starts, so the first inventory round already carries the
@@ -2080,6 +2080,7 @@ Namespace GalaxyTrack_Mobile
             Me.mROSpec = Me.BuildROSpec(209, CBool(0))
             Dim RetVal = Me.mLLRPComm.AddROSpec(Me.mROSpec)
             RetVal = Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
+            RetVal = Me.mLLRPComm.StartROSpec(Me.mROSpec.ROSpecID())
             Return RetVal
         End Function
 
