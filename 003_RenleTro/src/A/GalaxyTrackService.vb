@@ -7,10 +7,10 @@ Imports OpenNETCF.WindowsCE
 Namespace A
 
 ''' <summary>
-''' Every field is Shared, so all instances share one error flag, endpoint and configuration name.
+''' Every field but m_IsConnected is Shared, so all instances share one error flag, endpoint and name.
 ''' Whichever constructor or call ran last on any instance sets them.
 ''' </summary>
-Friend NotInheritable Class GalaxyTrackService
+Friend NotInheritable Class CoreClient
     ' Methods
     Shared Sub New()
         _hasError = False
@@ -38,14 +38,23 @@ Friend NotInheritable Class GalaxyTrackService
         End Get
     End Property
 
+    ''' <summary>True when the last call through this client reached the server.</summary>
+    Public ReadOnly Property IsConnected As Boolean
+        Get
+            Return m_IsConnected
+        End Get
+    End Property
+
     ' Methods
-    Public Function AuthenticateStation(ByVal stationId As String) As CoreAuthResponse
+    Public Function CoreReconnectByBase64SerialNumber(ByVal stationId As String) As CoreAuthResponse
         Dim client As New GalaxyTrackDataClient
         ' If the call throws, this placeholder is returned with an empty message, so this method
         ' never returns Nothing.
         Dim response As New CoreAuthResponse(ErrorCode.StationNotReady, "")
         Try
+            m_IsConnected = False
             response = client.AuthenticateStation(stationId)
+            m_IsConnected = True
             SyncClock(response.CurrentTime, 1)
             _hasError = response.IsError
         Catch ex As Exception
@@ -55,12 +64,14 @@ Friend NotInheritable Class GalaxyTrackService
         Return response
     End Function
 
-    Public Function LookupTag(ByVal stationKey As String, ByVal serialNumber As String) As TagLookupReply
+    Public Function LookupEPCDataBySerialNumber(ByVal stationKey As String, ByVal serialNumber As String) As TagLookupReply
         Dim response As New TagLookupReply(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient
+            m_IsConnected = False
             response = client.LookupEPCTagBySerialNumber_v2(stationKey, serialNumber)
+            m_IsConnected = True
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
             ' This is also reached when the reply arrived but the clock sync threw. The server's
@@ -73,12 +84,14 @@ Friend NotInheritable Class GalaxyTrackService
         Return response
     End Function
 
-    Public Function LogInventoryObservation(ByVal stationKey As String, ByVal observation As InventoryObservation) As CoreResponse
+    Public Function SendInventoryObservation(ByVal stationKey As String, ByVal observation As InventoryObservation) As CoreResponse
         Dim response As New CoreResponse(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient
+            m_IsConnected = False
             response = client.LogInventoryObservation_v2(stationKey, observation)
+            m_IsConnected = True
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
             response.SetError(ErrorCode.StationNotReady, e.Message)
@@ -106,12 +119,14 @@ Friend NotInheritable Class GalaxyTrackService
         Return result
     End Function
 
-    Public Function SetStationStatus(ByVal stationKey As String, ByVal status As StationStatus) As CoreResponse
+    Public Function UpdateStationStatus(ByVal stationKey As String, ByVal status As StationStatus) As CoreResponse
         Dim response As New CoreResponse(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient
+            m_IsConnected = False
             response = client.SetStationStatus_v2(stationKey, status)
+            m_IsConnected = True
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
             response.SetError(ErrorCode.StationNotReady, e.Message)
@@ -122,7 +137,7 @@ Friend NotInheritable Class GalaxyTrackService
         Return response
     End Function
 
-    Public Function LogTagObservation(ByVal stationKey As String, ByVal observation As TagObservation) As CoreResponse
+    Public Function StoreTagObservation(ByVal stationKey As String, ByVal observation As TagObservation) As CoreResponse
         ' This stays Nothing when the call throws, so callers must check HasError before using the
         ' result.
         Dim response As CoreResponse = Nothing
@@ -130,7 +145,9 @@ Friend NotInheritable Class GalaxyTrackService
         Dim failed As Boolean = False
         Try
             ' Unlike the other reporting calls, this one does not sync the device clock.
+            m_IsConnected = False
             response = client.LogTagObservation_v2(stationKey, observation)
+            m_IsConnected = True
             failed = response.IsError
         Catch ex As Exception
             failed = True
@@ -157,11 +174,13 @@ Friend NotInheritable Class GalaxyTrackService
         Return response
     End Function
 
-    Public Function StationLogOff(ByVal stationKey As String) As Boolean
+    Public Function DisconnectSpoolManager(ByVal stationKey As String) As Boolean
         Dim client As New GalaxyTrackDataClient
         Dim failed As Boolean = False
         Try
+            m_IsConnected = False
             client.StationLogOff_v2(stationKey)
+            m_IsConnected = True
             failed = False
         Catch ex As Exception
             failed = True
@@ -186,6 +205,7 @@ Friend NotInheritable Class GalaxyTrackService
     ' Fields
     Private Shared _endpointAddress As EndpointAddress
     Private Shared _hasError As Boolean
+    Private m_IsConnected As Boolean
     Public Shared EndpointConfigurationName As String
 End Class
 

@@ -1,0 +1,160 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports RenleTro.GalaxyTrack.IxreLia.Core
+Imports RenleTro.GalaxyTrack.IxreLia.Core.Microsoft.Tools.ServiceModel
+Imports BRIREZO96 = RenleTro.GalaxyTRACK.IxreLia.BRIREZO96
+
+' The host link (CoreControl, started as frmMain starts it) against the GalaxyTrack server stand-in
+' running in-process on a free port of 127.0.0.1. CoreControls share GalaxyTrackDataClient's endpoint,
+' so classes that start one run in one collection.
+<Collection("TagField")>
+Public Class HostLinkTests
+    Implements IDisposable
+
+    Private Const Station As String = "HANDHELD-01"
+    Private ReadOnly m_DataFile As String = IO.Path.GetTempFileName()
+    Private ReadOnly m_Port As Integer = FreePort()
+    Private m_Server As GalaxyTrackServer
+    Private m_Core As CoreControl
+    Private m_Auth As CoreAuthResponse
+    Private m_Online As Boolean
+    Private m_Sent As Integer
+    Private m_Stored As Integer
+
+    Public Sub New()
+        GalaxyTrackServer.Register(Station, m_DataFile)
+        m_Server = StartServer()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If m_Core IsNot Nothing Then m_Core.ShutdownWithWait()
+        m_Server.Stop()
+        IO.File.Delete(m_DataFile)
+    End Sub
+
+    Private Function StartServer() As GalaxyTrackServer
+        Dim server As New GalaxyTrackServer(m_Port, m_DataFile)
+        server.Start()
+        Return server
+    End Function
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    Private Sub StartCore(ByVal serial As String)
+        m_Core = New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)), serial)
+        AddHandler m_Core.ConnectionStatusChanged, Sub(s, online) m_Online = online
+        AddHandler m_Core.AuthenticationChanged, Sub(s, ar) m_Auth = ar
+        AddHandler m_Core.TagObservationSent, Sub(s, n) Threading.Interlocked.Increment(m_Sent)
+        AddHandler m_Core.TagObservationStored, Sub(s, n) Threading.Interlocked.Increment(m_Stored)
+        m_Core.SetStationStatus(False, True, False)
+        m_Core.Start()
+    End Sub
+
+    Private Sub StartConnected()
+        StartCore(Station)
+        Assert.True(WaitFor(Function() m_Online AndAlso m_Core.IsAuthorized()), "core did not sign in")
+    End Sub
+
+    ' Polls under the server's lock (the server updates its lists under it).
+    Private Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        Do
+            SyncLock m_Server
+                If condition() Then Return True
+            End SyncLock
+            Threading.Thread.Sleep(50)
+        Loop While sw.ElapsedMilliseconds < 30000
+        Return False
+    End Function
+
+    Private Shared Function NewObservation(ByVal serial As String) As TagObservation
+        Dim tag As New BRIREZO96(BRIREZO96.FilterValues.SingleItem, Date.Today, serial)
+        Return New TagObservation(Date.Now, tag, "Init", 0, 1, TagObservation.ObservationType.Initialize)
+    End Function
+
+    <Fact>
+    Public Sub RegisteredStationSignsInAndSendsItsStatus()
+        StartConnected()
+        Assert.False(m_Auth.IsError)
+        Assert.False(String.IsNullOrEmpty(m_Auth.AuthToken))
+        Assert.True(WaitFor(Function() m_Server.StationStatuses.Values.Any(Function(st) st.IsRunning AndAlso Not st.IsEnabled)))
+    End Sub
+
+    <Fact>
+    Public Sub UnregisteredStationIsRefused()
+        StartCore("HANDHELD-99")
+        Assert.True(WaitFor(Function() m_Auth IsNot Nothing))
+        Assert.Equal(GalaxyTrackData.ErrorCode.InvalidActivationKey, m_Auth.ErrCode)
+        Assert.False(m_Core.IsAuthorized())
+    End Sub
+
+    <Fact>
+    Public Sub LoggedTagObservationReachesTheServer()
+        StartConnected()
+        Dim obs As TagObservation = NewObservation("H123456")
+        Assert.True(m_Core.LogTagObservation(obs))
+        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData AndAlso o.StationName = "Init")))
+        Assert.True(WaitFor(Function() m_Sent > 0))
+    End Sub
+
+    <Fact>
+    Public Sub LookupAnswersTheTagLoggedForASerial()
+        StartConnected()
+        Dim obs As TagObservation = NewObservation("H123458")
+        m_Core.LogTagObservation(obs)
+        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
+        Dim reply As TagLookupReply = Nothing
+        Assert.True(m_Core.LookupEPCDataBySerialNumber("H123458", reply))
+        Assert.Equal(obs.EPCData, reply.EPCData)
+        Assert.Equal("H123458", BRIREZO96.TryConvertTagHexToBRIREZO96(reply.EPCData).SerialNumber)
+    End Sub
+
+    <Fact>
+    Public Sub LookupOfAnUnknownSerialIsRefused()
+        StartConnected()
+        Dim obs As TagObservation = NewObservation("H123459")
+        m_Core.LogTagObservation(obs)
+        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
+        Dim reply As TagLookupReply = Nothing
+        Assert.False(m_Core.LookupEPCDataBySerialNumber("R000001", reply))
+        Assert.Equal(GalaxyTrackData.ErrorCode.NotFound, reply.ErrCode)
+    End Sub
+
+    <Fact>
+    Public Sub InventoryObservationReachesTheServer()
+        StartConnected()
+        Dim reply As CoreResponse = Nothing
+        Assert.True(m_Core.SendInventoryObservation(New InventoryObservation("INV-7", "H123456", "Bay 3", Date.Now, 2), reply))
+        Dim stored As InventoryObservation = m_Server.InventoryObservations.Single()
+        Assert.Equal("INV-7", stored.InventoryId)
+        Assert.Equal("Bay 3", stored.Location)
+        Assert.Equal(2, stored.Quantity)
+    End Sub
+
+    <Fact>
+    Public Sub ObservationsAreSpooledWhileTheServerIsDownAndSentWhenItIsBack()
+        StartConnected()
+        m_Server.Stop()
+        Dim obs As TagObservation = NewObservation("H123457")
+        m_Core.LogTagObservation(obs)
+        Assert.True(WaitFor(Function() m_Stored > 0 AndAlso m_Core.TagObservationCount > 0))
+        m_Server = StartServer()
+        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
+        Assert.True(WaitFor(Function() m_Core.TagObservationCount = 0))
+    End Sub
+
+    <Fact>
+    Public Sub ServerFaultBecomesCFFaultException()
+        Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding(), _
+            New ServiceModel.EndpointAddress(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)))
+        Dim ex As CFFaultException = Assert.Throws(Of CFFaultException)(Function() client.StationLogOn())
+        Assert.Contains("StationLogOn", ex.FaultMessage)
+    End Sub
+
+End Class
