@@ -39,6 +39,10 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core.Microsoft.Tools.ServiceModel
         Protected Function Invoke(Of TREQUEST, TREPLY)(ByVal info As CFInvokeInfo, ByVal request As TREQUEST) As TREPLY
             Dim factory As IChannelFactory(Of IRequestChannel) = m_Binding.BuildChannelFactory(Of IRequestChannel)(m_Parameters)
             factory.Open()
+            ' Mono's HTTP channel completes on the caller's SynchronizationContext, which a window
+            ' thread waiting here would never run: the call runs without it.
+            Dim context As Global.System.Threading.SynchronizationContext = Global.System.Threading.SynchronizationContext.Current
+            Global.System.Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
             Try
                 Dim channel As IRequestChannel = factory.CreateChannel(m_RemoteAddress)
                 channel.Open()
@@ -55,6 +59,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core.Microsoft.Tools.ServiceModel
                 channel.Close()
                 Return result
             Finally
+                Global.System.Threading.SynchronizationContext.SetSynchronizationContext(context)
                 factory.Abort()
             End Try
         End Function
