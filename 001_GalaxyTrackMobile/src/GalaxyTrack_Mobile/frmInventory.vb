@@ -83,7 +83,7 @@ Partial Public Class frmInventory
         End If
 
         'Client DLL. Add observation so user can connect if disconnected.
-        InvObsMonitor = New InventoryObsMonitor
+        InvObsMonitor = New InventoryObsMonitor(HostControl)
         InvObsMonitor.Start()
 
         InventoryAntennas = PersistenceHelpers.StringToBits(SettingsModule.Settings.InventoryAntennaMask)

@@ -157,6 +157,69 @@ Friend NotInheritable Class LicenseSettings
         End Set
     End Property
 
+    ' Reader and host settings, saved in the licence file beside the licence values.
+    Public Property EnabledAntennas As String = "1000000000000000"
+    Public Property PowerLevelInventory As Double = 300
+    Public Property PowerLevelInitialize As Double = 300
+    Public Property HostIPAddress As String = "127.0.0.1"
+
+    Public ReadOnly Property InventoryAntennaMask As String
+        Get
+            Return Me.EnabledAntennas
+        End Get
+    End Property
+
+    Public ReadOnly Property InventoryTxPwr As Double
+        Get
+            Return Me.PowerLevelInventory
+        End Get
+    End Property
+
+    Public ReadOnly Property InitAntennaPower As Double
+        Get
+            Return Me.PowerLevelInitialize
+        End Get
+    End Property
+
+    Public ReadOnly Property LocationString As String
+        Get
+            Return Me.HostIPAddress
+        End Get
+    End Property
+
+    Public ReadOnly Property Context As String
+        Get
+            Return Me.HostIPAddress
+        End Get
+    End Property
+
+    ''' <summary>The GalaxyTrack service on HostIPAddress, at the path of the client's default endpoint.</summary>
+    Public ReadOnly Property HostAppId As Uri
+        Get
+            Return New Uri("http://" & Me.HostIPAddress & Global.RenleTro.GalaxyTrack.IxreLia.Core.GalaxyTrackDataClient.EndpointAddress.Uri.AbsolutePath)
+        End Get
+    End Property
+
+    Public ReadOnly Property CoreFacility As Uri
+        Get
+            Return Me.HostAppId
+        End Get
+    End Property
+
+    Public ReadOnly Property AppId As Uri
+        Get
+            Return Me.HostAppId
+        End Get
+    End Property
+
+    Public Sub EnableWlan()
+        Global.Symbol.Device.WlanRadio.SwitchOn()
+    End Sub
+
+    Public Function Save() As Boolean
+        Return Me.SaveLicense()
+    End Function
+
     Public Function SaveLicense() As Boolean
         ' Save to a temp file (XmlFileFormat) 
         ' followed by a "Safe" move/copy operation.
@@ -196,6 +259,10 @@ Friend NotInheritable Class LicenseSettings
             writer.WriteElementString(EmbeddedStrings.ReadString(533), Me.m_daysAllowed.ToString())
             writer.WriteElementString(EmbeddedStrings.ReadString(564), Me.m_supportInfo)
             writer.WriteElementString(EmbeddedStrings.ReadString(591), Me.m_launchCount.ToString())
+            writer.WriteElementString("EnabledAntennas", Me.EnabledAntennas)
+            writer.WriteElementString("PowerLevelInventory", Me.PowerLevelInventory.ToString(Globalization.CultureInfo.InvariantCulture))
+            writer.WriteElementString("PowerLevelInitialize", Me.PowerLevelInitialize.ToString(Globalization.CultureInfo.InvariantCulture))
+            writer.WriteElementString("HostIPAddress", Me.HostIPAddress)
             writer.WriteEndElement()
             writer.WriteEndDocument()
             writer.Close()
@@ -239,6 +306,12 @@ Friend NotInheritable Class LicenseSettings
                 Me.m_supportInfo = "COM4:"
                 Me.m_launchCount = 10
             End Try
+            If root.Item("HostIPAddress") IsNot Nothing Then
+                Me.EnabledAntennas = root.Item("EnabledAntennas").InnerText
+                Me.PowerLevelInventory = Double.Parse(root.Item("PowerLevelInventory").InnerText, Globalization.CultureInfo.InvariantCulture)
+                Me.PowerLevelInitialize = Double.Parse(root.Item("PowerLevelInitialize").InnerText, Globalization.CultureInfo.InvariantCulture)
+                Me.HostIPAddress = root.Item("HostIPAddress").InnerText
+            End If
 
             Return True
         Catch ex As Exception

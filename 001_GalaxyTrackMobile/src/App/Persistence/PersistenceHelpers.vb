@@ -20,17 +20,16 @@ Friend Module PersistenceHelpers
     Public Function BitsToString(ByVal bits() As Boolean) As String
         Dim result As String = ""
         For Each bit As Boolean In bits
-            ' True is written as character &H30 and False as &H31.
-            result += CChar(IIf(bit, ChrW(CInt(&H30)), ChrW(CInt(&H31))))
+            ' True is written as character &H31 and False as &H30.
+            result += CChar(IIf(bit, ChrW(CInt(&H31)), ChrW(CInt(&H30))))
         Next bit
         Return result
     End Function
 
     Public Function StringToBits(ByVal text As String) As Boolean()
         Dim bits As Boolean() = New Boolean(CInt(&HF)) {}
-        ' Positions 0 to 9 and any past the text stay False, and characters past index 15 are
-        ' ignored. A 12-character text sets only bits 10 and 11.
-        For index As Integer = CInt(&HA) To text.Length - CInt(&H1) Step CInt(&H1)
+        ' Positions past the text stay False, and characters past index 15 are ignored.
+        For index As Integer = CInt(&H0) To text.Length - CInt(&H1) Step CInt(&H1)
             If index >= bits.Length Then
                 Exit For
             End If
