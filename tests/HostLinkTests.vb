@@ -1,13 +1,9 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports RenleTro.GalaxyTrack.IxreLia.Core
 Imports RenleTro.GalaxyTrack.IxreLia.Core.Microsoft.Tools.ServiceModel
 Imports BRIREZO96 = RenleTro.GalaxyTRACK.IxreLia.BRIREZO96
 
 ' The host link (CoreControl, started as frmMain starts it) against the GalaxyTrack server stand-in
-' running in-process on a free port of 127.0.0.1. CoreControls share GalaxyTrackDataClient's endpoint,
-' so classes that start one run in one collection.
-<Collection("TagField")>
+' running in-process on a free port of 127.0.0.1.
 Public Class HostLinkTests
     Implements IDisposable
 
@@ -38,14 +34,6 @@ Public Class HostLinkTests
         Return server
     End Function
 
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
-
     Private Sub StartCore(ByVal serial As String)
         m_Core = New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)), serial)
         AddHandler m_Core.ConnectionStatusChanged, Sub(s, online) m_Online = online
@@ -63,14 +51,11 @@ Public Class HostLinkTests
 
     ' Polls under the server's lock (the server updates its lists under it).
     Private Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        Do
-            SyncLock m_Server
-                If condition() Then Return True
-            End SyncLock
-            Threading.Thread.Sleep(50)
-        Loop While sw.ElapsedMilliseconds < 30000
-        Return False
+        Return TestSupport.WaitFor(Function()
+                                       SyncLock m_Server
+                                           Return condition()
+                                       End SyncLock
+                                   End Function, 30000)
     End Function
 
     Private Shared Function NewObservation(ByVal serial As String) As TagObservation

@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports RenleTro.GalaxyTrack.IxreLia.Core
 Imports BRIREZO96 = RenleTro.GalaxyTRACK.IxreLia.BRIREZO96
 
@@ -16,11 +14,7 @@ Public Class HostTypesTests
 
     <Fact>
     Public Sub UnreachableServerLeavesTheCoreUnauthorized()
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Dim core As New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", port)), "HANDHELD-01")
+        Dim core As New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", FreePort())), "HANDHELD-01")
         Dim auth As CoreAuthResponse = Nothing
         AddHandler core.AuthenticationChanged, Sub(s, ar) auth = ar
 

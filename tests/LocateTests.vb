@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
@@ -8,9 +6,7 @@ Imports BRIREZO96 = RenleTro.GalaxyTRACK.IxreLia.BRIREZO96
 Imports frmLocate = GalaxyTrack_Mobile.frmLocate
 
 ' Locate Spa: frmLocate opened with a CoreControl that the server stand-in authorized, the handheld
-' reader stand-in reading the tag field. Form tests: run under Xvfb. The tag field's environment
-' variable is process-wide, hence the collection.
-<Collection("TagField")>
+' reader stand-in reading the tag field. Form tests: run under Xvfb.
 Public Class LocateTests
     Implements IDisposable
 
@@ -24,13 +20,12 @@ Public Class LocateTests
     Public Sub New()
         Environment.SetEnvironmentVariable("GALAXYTRACK_TAGFIELD", m_TagField)
         GalaxyTrackServer.Register(Station, m_DataFile)
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start() : Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
+        Dim port As Integer = FreePort()
         m_Server = New GalaxyTrackServer(port, m_DataFile)
         m_Server.Start()
         m_Core = New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", port)), Station)
         m_Core.Start()
-        Assert.True(WaitFor(Function() m_Core.IsAuthorized()), "core did not sign in")
+        Assert.True(WaitFor(Function() m_Core.IsAuthorized(), 30000), "core did not sign in")
         Dim shown As New ManualResetEventSlim()
         Dim ui As New Thread(Sub()
                                  m_Form = New frmLocate(m_Core)
@@ -48,15 +43,6 @@ Public Class LocateTests
         m_Server.Stop()
         IO.File.Delete(m_DataFile) : IO.File.Delete(m_TagField)
     End Sub
-
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        Do
-            If condition() Then Return True
-            Thread.Sleep(50)
-        Loop While sw.ElapsedMilliseconds < 30000
-        Return False
-    End Function
 
     Private Function Text(ByVal name As String) As String
         Return CStr(m_Form.Invoke(Function() m_Form.Controls(name).Text))
@@ -90,12 +76,12 @@ Public Class LocateTests
                                 SyncLock m_Server ' the server updates its lists under this lock
                                     Return m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)
                                 End SyncLock
-                            End Function))
+                            End Function, 30000))
         IO.File.WriteAllText(m_TagField, "# PC+EPC TID antenna RSSI distance" & vbLf &
                              tag.GetHexStringFull().Replace(".", "") & " E2801105 1 -45 42" & vbLf)
         ClickLocate("H223344")
         Assert.Equal("Locating Spa: " & tag.GetDisplayString() & "...", Text("lblSpaTagStatus"))
-        Assert.True(WaitFor(Function() Bar() = 42), "proximity bar did not move")
+        Assert.True(WaitFor(Function() Bar() = 42, 30000), "proximity bar did not move")
         ' Idle beeps every 4 s; a distance of 42 gives the shortest period.
         Assert.True(BeepsInHalfASecond() > 20)
         ClickLocate() ' Stop: no more reads, so the bar stays idle

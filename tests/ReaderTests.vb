@@ -6,7 +6,6 @@ Imports BRIREZO96Factory = RenleTro.GalaxyTRACK.IxreLia.BRIREZO96Factory
 
 ' LLRPControl driven as frmInventory and frmInitSpaTag drive it, against the LLRP stand-in's
 ' simulated reader reading a tag field file of the test's own.
-<Collection("TagField")>
 Public Class ReaderTests
     Implements IDisposable
 
@@ -37,14 +36,6 @@ Public Class ReaderTests
         Return String.Concat(words.Select(Function(w) w.ToString("X4"))) & " E2003412" & words(6).ToString("X4") & " " & antenna & " -52 40"
     End Function
 
-    Private Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 10000) As Boolean
-        Dim until As Date = Date.Now.AddMilliseconds(ms)
-        Do Until condition() OrElse Date.Now > until
-            Threading.Thread.Sleep(50)
-        Loop
-        Return condition()
-    End Function
-
     ' frmInventory: antennas from the mask, then a trigger press.
     Private Sub PressTrigger(ByVal ParamArray antennas As Integer())
         m_Ctrl = New LLRPControl(gsSage96)
@@ -73,7 +64,7 @@ Public Class ReaderTests
     Public Sub TriggerPressReadsTheTagsOnTheEnabledAntennasAsBRIREZO96()
         IO.File.WriteAllLines(m_Field, {"# tags", FieldLine(Serial(1), 1), FieldLine(Serial(2), 2), FieldLine(Serial(3), 3)})
         PressTrigger(1, 2)
-        Assert.True(WaitFor(Function() m_Read.Count >= 2), "no tags read")
+        Assert.True(WaitFor(Function() m_Read.Count >= 2, 10000), "no tags read")
         Threading.Thread.Sleep(500)
         Dim serials = m_Read.Select(Function(t) DirectCast(t.EPCTag, BRIREZO96).SerialNumber).OrderBy(Function(s) s)
         Assert.Equal({"A000001", "A000002"}, serials)
@@ -85,7 +76,7 @@ Public Class ReaderTests
         IO.File.WriteAllLines(m_Field, {FieldLine(Serial(1), 1)})
         Dim newTag = Serial(424242)
         WriteTag(newTag)
-        Assert.True(WaitFor(Function() m_Response IsNot Nothing), "no write response")
+        Assert.True(WaitFor(Function() m_Response IsNot Nothing, 10000), "no write response")
         Assert.True(m_Response.Item1, m_Response.Item3)
         Assert.Equal(newTag.SerialNumber, DirectCast(m_Response.Item2, BRIREZO96).SerialNumber)
         Assert.StartsWith(FieldLine(newTag, 1).Split(" "c)(0) & " ", IO.File.ReadAllLines(m_Field)(0))
@@ -96,7 +87,7 @@ Public Class ReaderTests
     Public Sub WriteTagThatTheTagCannotHoldFailsWithNoTagFound()
         IO.File.WriteAllLines(m_Field, {"20001111222233334444 E2003412B0000001 1 -52 40"})
         WriteTag(Serial(7))
-        Assert.True(WaitFor(Function() m_Response IsNot Nothing), "no write response")
+        Assert.True(WaitFor(Function() m_Response IsNot Nothing, 10000), "no write response")
         Assert.False(m_Response.Item1)
         Assert.Equal("No Tag Found", m_Response.Item3)
         Assert.StartsWith("20001111222233334444 ", IO.File.ReadAllLines(m_Field)(0))
@@ -107,7 +98,7 @@ Public Class ReaderTests
         Dim lines = {FieldLine(Serial(1), 1), FieldLine(Serial(2), 1)}
         IO.File.WriteAllLines(m_Field, lines)
         WriteTag(Serial(9))
-        Assert.True(WaitFor(Function() m_Response IsNot Nothing), "no write response")
+        Assert.True(WaitFor(Function() m_Response IsNot Nothing, 10000), "no write response")
         Assert.False(m_Response.Item1)
         Assert.Equal("TOO MANY TAGS DETECTED", m_Response.Item3)
         Assert.Equal(lines, IO.File.ReadAllLines(m_Field))
