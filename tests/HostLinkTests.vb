@@ -14,6 +14,7 @@ Public Class HostLinkTests
     Private m_Core As CoreControl
     Private m_Auth As CoreAuthResponse
     Private m_Online As Boolean
+    Private m_OfflineEvents As Integer
     Private m_Sent As Integer
     Private m_Stored As Integer
 
@@ -36,7 +37,10 @@ Public Class HostLinkTests
 
     Private Sub StartCore(ByVal serial As String)
         m_Core = New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)), serial)
-        AddHandler m_Core.ConnectionStatusChanged, Sub(s, online) m_Online = online
+        AddHandler m_Core.ConnectionStatusChanged, Sub(s, online)
+                                                        m_Online = online
+                                                        If Not online Then Threading.Interlocked.Increment(m_OfflineEvents)
+                                                    End Sub
         AddHandler m_Core.AuthenticationChanged, Sub(s, ar) m_Auth = ar
         AddHandler m_Core.TagObservationSent, Sub(s, n) Threading.Interlocked.Increment(m_Sent)
         AddHandler m_Core.TagObservationStored, Sub(s, n) Threading.Interlocked.Increment(m_Stored)
@@ -72,9 +76,12 @@ Public Class HostLinkTests
     End Sub
 
     <Fact>
-    Public Sub UnregisteredStationIsRefused()
+    Public Sub UnregisteredStationIsRefusedAndSignsInOnlyAsOftenAsTheBackOffAllows()
         StartCore("HANDHELD-99")
         Assert.True(WaitFor(Function() m_Auth IsNot Nothing))
+        Threading.Thread.Sleep(3000)
+        ' The starting reconnect period is about 1 s.
+        Assert.InRange(m_Server.SignIns, 2, 5)
         Assert.Equal(GalaxyTrackData.ErrorCode.InvalidActivationKey, m_Auth.ErrCode)
         Assert.False(m_Core.IsAuthorized())
     End Sub
@@ -98,6 +105,18 @@ Public Class HostLinkTests
         Assert.True(m_Core.LookupEPCDataBySerialNumber("H123458", reply))
         Assert.Equal(obs.EPCData, reply.EPCData)
         Assert.Equal("H123458", BRIREZO96.TryConvertTagHexToBRIREZO96(reply.EPCData).SerialNumber)
+    End Sub
+
+    <Fact>
+    Public Sub LookupsFromAnotherThreadLeaveTheLinkOnline()
+        StartConnected()
+        Dim reply As TagLookupReply = Nothing
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        While sw.ElapsedMilliseconds < 4000
+            m_Core.LookupEPCDataBySerialNumber("R000001", reply)
+        End While
+        Assert.Equal(0, m_OfflineEvents)
+        Assert.True(m_Online AndAlso m_Core.IsConnected)
     End Sub
 
     <Fact>

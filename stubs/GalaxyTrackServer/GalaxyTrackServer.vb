@@ -25,6 +25,7 @@ Public Class GalaxyTrackServer
     Public ReadOnly TagObservations As New List(Of TagObservation)
     Public ReadOnly InventoryObservations As New List(Of InventoryObservation)
     Public ReadOnly StationStatuses As New Dictionary(Of String, StationStatus)
+    Public SignIns As Integer   ' sign-in calls answered
 
     Shared Sub New()
         RenleTro.GalaxyTRACK.IxreLia.BRIREZO96Factory.Register()
@@ -130,6 +131,7 @@ Public Class GalaxyTrackServer
     End Function
 
     Private Function Authenticate(ByVal stationKey As String) As CoreAuthResponse
+        SignIns += 1
         If String.IsNullOrEmpty(stationKey) OrElse Not File.Exists(m_DataFile) OrElse _
            Not File.ReadAllLines(m_DataFile).Any(Function(l) l.Trim() = stationKey) Then
             Return New CoreAuthResponse(GalaxyTrackData.ErrorCode.InvalidActivationKey, "Station is not registered")

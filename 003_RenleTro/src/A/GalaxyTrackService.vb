@@ -7,7 +7,7 @@ Imports OpenNETCF.WindowsCE
 Namespace A
 
 ''' <summary>
-''' Every field but m_IsConnected is Shared, so all instances share one error flag, endpoint and name.
+''' Every field but _isConnected is Shared, so all instances share one error flag, endpoint and name.
 ''' Whichever constructor or call ran last on any instance sets them.
 ''' </summary>
 Friend NotInheritable Class CoreClient
@@ -38,10 +38,10 @@ Friend NotInheritable Class CoreClient
         End Get
     End Property
 
-    ''' <summary>True when the last call through this client reached the server.</summary>
+    ''' <summary>True from an accepted sign-in until a sign-in is refused or a call does not reach the server.</summary>
     Public ReadOnly Property IsConnected As Boolean
         Get
-            Return m_IsConnected
+            Return _isConnected
         End Get
     End Property
 
@@ -52,12 +52,12 @@ Friend NotInheritable Class CoreClient
         ' never returns Nothing.
         Dim response As New CoreAuthResponse(ErrorCode.StationNotReady, "")
         Try
-            m_IsConnected = False
             response = client.AuthenticateStation(stationId)
-            m_IsConnected = True
+            _isConnected = Not response.IsError
             SyncClock(response.CurrentTime, 1)
             _hasError = response.IsError
         Catch ex As Exception
+            _isConnected = False
             _hasError = True
         End Try
         client = Nothing
@@ -69,11 +69,10 @@ Friend NotInheritable Class CoreClient
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient
-            m_IsConnected = False
             response = client.LookupEPCTagBySerialNumber_v2(stationKey, serialNumber)
-            m_IsConnected = True
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
+            _isConnected = False
             ' This is also reached when the reply arrived but the clock sync threw. The server's
             ' reply is then marked as failed.
             response.SetError(ErrorCode.StationNotReady, e.Message)
@@ -89,11 +88,10 @@ Friend NotInheritable Class CoreClient
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient
-            m_IsConnected = False
             response = client.LogInventoryObservation_v2(stationKey, observation)
-            m_IsConnected = True
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
+            _isConnected = False
             response.SetError(ErrorCode.StationNotReady, e.Message)
         Finally
             client = Nothing
@@ -124,11 +122,10 @@ Friend NotInheritable Class CoreClient
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient
-            m_IsConnected = False
             response = client.SetStationStatus_v2(stationKey, status)
-            m_IsConnected = True
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
+            _isConnected = False
             response.SetError(ErrorCode.StationNotReady, e.Message)
         Finally
             client = Nothing
@@ -145,11 +142,10 @@ Friend NotInheritable Class CoreClient
         Dim failed As Boolean = False
         Try
             ' Unlike the other reporting calls, this one does not sync the device clock.
-            m_IsConnected = False
             response = client.LogTagObservation_v2(stationKey, observation)
-            m_IsConnected = True
             failed = response.IsError
         Catch ex As Exception
+            _isConnected = False
             failed = True
         End Try
         client = Nothing
@@ -178,11 +174,10 @@ Friend NotInheritable Class CoreClient
         Dim client As New GalaxyTrackDataClient
         Dim failed As Boolean = False
         Try
-            m_IsConnected = False
             client.StationLogOff_v2(stationKey)
-            m_IsConnected = True
             failed = False
         Catch ex As Exception
+            _isConnected = False
             failed = True
         End Try
         client = Nothing
@@ -205,7 +200,7 @@ Friend NotInheritable Class CoreClient
     ' Fields
     Private Shared _endpointAddress As EndpointAddress
     Private Shared _hasError As Boolean
-    Private m_IsConnected As Boolean
+    Private _isConnected As Boolean
     Public Shared EndpointConfigurationName As String
 End Class
 
