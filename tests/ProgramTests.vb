@@ -19,4 +19,22 @@ Public Class ProgramTests
         Assert.Equal(bits, loaded)
     End Sub
 
+    ' The validator rules as frmConfig (power boxes) and frmInitSpaTag (serial box) set them.
+    <Fact>
+    Public Sub EntryBoxesRefuseWhatTheirJobsCannotTake()
+        Dim validator As New RenleTro.Windows.Forms.FormValidator
+        Dim power As New Windows.Forms.TextBox, serial As New Windows.Forms.TextBox
+        validator.AddDouble(power, 30, 1000, 0, 0, False, False)
+        validator.AddCustomRegEx(serial, PersistenceHelpers.CodePattern, "", True)
+        power.Text = " 300.5"
+        Assert.False(validator.IsControlValid(power))
+        power.Text = " 300"
+        Assert.True(validator.IsControlValid(power))
+        serial.Text = "Hello"
+        Assert.False(validator.IsControlValid(serial))
+        serial.Text = "A000001"
+        Assert.True(validator.IsControlValid(serial))
+        Assert.Equal("A000001", New RenleTro.GalaxyTRACK.IxreLia.BRIREZO96(RenleTro.GalaxyTRACK.IxreLia.BRIREZO96.FilterValues.SingleItem, Date.Today, serial.Text).SerialNumber)
+    End Sub
+
 End Class

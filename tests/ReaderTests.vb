@@ -13,6 +13,7 @@ Public Class ReaderTests
     Private m_Ctrl As LLRPControl
     Private ReadOnly m_Read As New List(Of LLRPControl.TagActivity)
     Private m_Response As Tuple(Of Boolean, EPCEncoding, String)
+    Private m_State As LLRPControl.CtrlState
 
     Shared Sub New()
         BRIREZO96Factory.Register()
@@ -40,6 +41,7 @@ Public Class ReaderTests
     Private Sub PressTrigger(ByVal ParamArray antennas As Integer())
         m_Ctrl = New LLRPControl(gsSage96)
         AddHandler m_Ctrl.RFIDTagsRead, Sub(s, list) m_Read.AddRange(list)
+        AddHandler m_Ctrl.StatusChange, Sub(s, state) m_State = state
         m_Ctrl.Start()
         m_Ctrl.ClearAntennaConfiguration()
         For Each antenna In antennas
@@ -69,6 +71,15 @@ Public Class ReaderTests
         Dim serials = m_Read.Select(Function(t) DirectCast(t.EPCTag, BRIREZO96).SerialNumber).OrderBy(Function(s) s)
         Assert.Equal({"A000001", "A000002"}, serials)
         Assert.Equal({1, 2}, m_Read.Select(Function(t) t.Antenna).OrderBy(Function(a) a))
+    End Sub
+
+    <Fact>
+    Public Sub TriggerReleaseStopsTheRead()
+        IO.File.WriteAllLines(m_Field, {FieldLine(Serial(1), 1)})
+        PressTrigger(1)
+        Assert.True(WaitFor(Function() m_Read.Count >= 1, 10000), "no tags read")
+        Assert.True(m_Ctrl.StopReadTagWithWait())
+        Assert.Equal(LLRPControl.CtrlState.Stopped, m_State)
     End Sub
 
     <Fact>

@@ -76,8 +76,6 @@ Namespace RFID.EPCglobal.TDS
     ''' <summary>A tag whose PC toggle bit is set: its AFI, not an EPC header, names its scheme.</summary>
     <CLSCompliant(False)>
     Public MustInherit Class NonEPCTag : Inherits EPCMemory
-        Public Const NON_EPC As Boolean = True
-
         Protected Sub New()
         End Sub
 

@@ -33,10 +33,6 @@ Namespace Threading
             Return Count = 0
         End Function
 
-        Public Function IsFull() As Boolean
-            Return Count >= mCapacity
-        End Function
-
         Public Function TryEnqueue(ByVal item As T) As Boolean
             SyncLock mQueue
                 If mQueue.Count >= mCapacity Then Return False

@@ -20,18 +20,11 @@ Namespace Symbol.Audio
 
     Public Class Controller
         Implements IDisposable
-        Private mLastPlayed As String
         Private mPlayCount As Integer
         Private mDisposed As Boolean
 
         Public Sub New(ByVal device As Device)
         End Sub
-
-        Public ReadOnly Property LastPlayed() As String
-            Get
-                Return mLastPlayed
-            End Get
-        End Property
 
         Public ReadOnly Property PlayCount() As Integer
             Get
@@ -42,7 +35,6 @@ Namespace Symbol.Audio
         Public Sub PlayWaveFile(ByVal fileName As String)
             SyncLock Me
                 If mDisposed Then Return
-                mLastPlayed = fileName
                 mPlayCount += 1
             End SyncLock
         End Sub

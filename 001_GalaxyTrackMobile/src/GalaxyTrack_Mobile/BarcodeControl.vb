@@ -19,7 +19,7 @@ Namespace GalaxyTrack_Mobile
                 m_Barcode2.Enable()
                 Return True
             Catch ex As Exception
-                AppLogger.LogMsg(LogLevel.Error, "InitBarcode()", ex.Message)
+                AppLogger.LogMsg(LogLevel.Error, "InitBarcode(): {0}", ex.Message)
                 Return False
             End Try
         End Function

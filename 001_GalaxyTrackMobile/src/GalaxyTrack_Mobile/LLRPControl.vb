@@ -1005,7 +1005,7 @@ Namespace GalaxyTrack_Mobile
                     Dim Ok = Me.HandleReadTagStart()
                 Case CtrlEventId.TagsRead
                     RaiseEvent RFIDTagsRead(Me, CType(Cmd.Data, List(Of TagActivity)))
-                Case CtrlEventId.InventoryStop
+                Case CtrlEventId.InventoryStop, CtrlEventId.ReadTagStop
                     Dim Ok = Me.HandleInventoryStop()
                     SetState(CtrlState.Stopped)
                 Case CtrlEventId.WriteTagStart
@@ -2116,7 +2116,7 @@ Namespace GalaxyTrack_Mobile
         Protected Function HandleInventoryStop() As Boolean
             ' Delete any prior specs for the device ...
             Me.DeleteAllSpecs()
-            ' Signals StopInventoryWithWait only after all specs are deleted.
+            ' Signals StopInventoryWithWait and StopReadTagWithWait only after all specs are deleted.
             Return Me.mReadTagStopped.Set()
         End Function
 

@@ -71,7 +71,7 @@ Public Class frmInitSpaTag
 
         'initialize and set up to use the form validator
         Me.m_FormValidator = New RenleTro.Windows.Forms.FormValidator
-        Me.m_FormValidator.AddCustomRegEx(Me.BarcodeTextBox, "", "Must be 25-digit address value", True)
+        Me.m_FormValidator.AddCustomRegEx(Me.BarcodeTextBox, PersistenceHelpers.CodePattern, "Must be 25-digit address value", True)
         AddHandler Me.m_FormValidator.ControlValidated, AddressOf m_FormValidator_ControlValidated
 
         'Add a hook into the core's connection status.

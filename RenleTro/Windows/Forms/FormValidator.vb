@@ -22,7 +22,7 @@ Namespace Windows.Forms
                     If t.Trim() = "" Then Return allowEmpty
                     Dim d As Double
                     If Not Double.TryParse(t, NumberStyles.Float, CultureInfo.CurrentCulture, d) Then Return False
-                    Dim sep As Integer = t.IndexOf(CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+                    Dim sep As Integer = t.Trim().IndexOf(CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
                     If sep >= 0 AndAlso t.Trim().Length - sep - 1 > decimals Then Return False
                     Return d >= minValue AndAlso d <= maxValue AndAlso (allowNegative OrElse d >= 0)
                 End Function)

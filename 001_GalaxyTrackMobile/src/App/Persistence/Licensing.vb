@@ -1,11 +1,12 @@
 Namespace App.Persistence
 ''' <summary>
-''' The licence check the program runs at start. No key is made here: a licence file without a
-''' licence key is refused.
+''' The licence check the program runs at start. The sources hold no key verifier, so no key can be
+''' verified: the licence file is read and every licence is refused. No key is made here.
 ''' </summary>
 Friend Module Licensing
     Public Function CheckLicense() As Boolean
-        Return SettingsModule.Settings.IsLicenseValid() AndAlso Not String.IsNullOrEmpty(SettingsModule.Settings.LicenseKey)
+        SettingsModule.Settings.IsLicenseValid()
+        Return False
     End Function
 
     Public Function SaveLicenseFile() As Boolean
