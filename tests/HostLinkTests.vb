@@ -96,7 +96,7 @@ Public Class HostLinkTests
     End Sub
 
     <Fact>
-    Public Sub LookupAnswersTheTagLoggedForASerial()
+    Public Sub LookupAnswersTheTagLoggedForASerialAndRefusesAnUnknownOne()
         StartConnected()
         Dim obs As TagObservation = NewObservation("H123458")
         m_Core.LogTagObservation(obs)
@@ -105,6 +105,8 @@ Public Class HostLinkTests
         Assert.True(m_Core.LookupEPCDataBySerialNumber("H123458", reply))
         Assert.Equal(obs.EPCData, reply.EPCData)
         Assert.Equal("H123458", BRIREZO96.TryConvertTagHexToBRIREZO96(reply.EPCData).SerialNumber)
+        Assert.False(m_Core.LookupEPCDataBySerialNumber("R000001", reply))
+        Assert.Equal(GalaxyTrackData.ErrorCode.NotFound, reply.ErrCode)
     End Sub
 
     <Fact>
@@ -117,17 +119,6 @@ Public Class HostLinkTests
         End While
         Assert.Equal(0, m_OfflineEvents)
         Assert.True(m_Online AndAlso m_Core.IsConnected)
-    End Sub
-
-    <Fact>
-    Public Sub LookupOfAnUnknownSerialIsRefused()
-        StartConnected()
-        Dim obs As TagObservation = NewObservation("H123459")
-        m_Core.LogTagObservation(obs)
-        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
-        Dim reply As TagLookupReply = Nothing
-        Assert.False(m_Core.LookupEPCDataBySerialNumber("R000001", reply))
-        Assert.Equal(GalaxyTrackData.ErrorCode.NotFound, reply.ErrCode)
     End Sub
 
     <Fact>

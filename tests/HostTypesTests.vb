@@ -26,11 +26,7 @@ Public Class HostTypesTests
 
         core.Start()
         Try
-            Dim sw As Stopwatch = Stopwatch.StartNew()
-            While auth Is Nothing AndAlso sw.ElapsedMilliseconds < 30000
-                Threading.Thread.Sleep(50)
-            End While
-            Assert.NotNull(auth)
+            Assert.True(WaitFor(Function() auth IsNot Nothing, 30000))
             Assert.Equal(GalaxyTrackData.ErrorCode.StationNotReady, auth.ErrCode)
             Assert.False(core.IsAuthorized())
             Assert.False(core.IsConnected)

@@ -47,7 +47,7 @@ Namespace RFID.EPCglobal.TDS
 
         ''' <summary>The EPC words as hex, four digits a word.</summary>
         Public Function GetHexString() As String
-            Return String.Concat(Array.ConvertAll(mEPCData, Function(w) w.ToString("X4")))
+            Return Utility.ArrayEx.AsString(mEPCData, "X4", "")
         End Function
 
         ''' <summary>The PC word, ".", then the EPC words: the form EPCEncodingFactory.TryParseHex reads.</summary>

@@ -29,13 +29,10 @@ Namespace RFID.EPCglobal.TDS
         End Function
 
         Public Function GetFullDataAsBytes() As Byte()
-            Dim Words As UInt16() = GetFullData()
-            Dim Bytes(Words.Length * 2 - 1) As Byte
-            For i As Integer = 0 To Words.Length - 1
-                Bytes(2 * i) = CByte(Words(i) >> 8)
-                Bytes(2 * i + 1) = CByte(Words(i) And &HFF)
-            Next
-            Return Bytes
+            Using Writer As New Utility.ByteWriter()
+                Writer.Write(GetFullData())
+                Return Writer.Data()
+            End Using
         End Function
 
         Public Overloads Function Equals(ByVal Other As EPCMemory) As Boolean

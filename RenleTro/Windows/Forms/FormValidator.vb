@@ -19,11 +19,12 @@ Namespace Windows.Forms
                              ByVal decimals As Integer, ByVal allowEmpty As Boolean, ByVal allowNegative As Boolean)
             Add(c, value.ToString(CultureInfo.CurrentCulture), _
                 Function(t)
-                    If t.Trim() = "" Then Return allowEmpty
+                    Dim s As String = t.Trim()
+                    If s = "" Then Return allowEmpty
                     Dim d As Double
-                    If Not Double.TryParse(t, NumberStyles.Float, CultureInfo.CurrentCulture, d) Then Return False
-                    Dim sep As Integer = t.Trim().IndexOf(CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-                    If sep >= 0 AndAlso t.Trim().Length - sep - 1 > decimals Then Return False
+                    If Not Double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, d) Then Return False
+                    Dim sep As Integer = s.IndexOf(CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+                    If sep >= 0 AndAlso s.Length - sep - 1 > decimals Then Return False
                     Return d >= minValue AndAlso d <= maxValue AndAlso (allowNegative OrElse d >= 0)
                 End Function)
         End Sub
