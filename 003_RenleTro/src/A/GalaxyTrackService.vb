@@ -47,7 +47,7 @@ Friend NotInheritable Class CoreClient
 
     ' Methods
     Public Function CoreReconnectByBase64SerialNumber(ByVal stationId As String) As CoreAuthResponse
-        Dim client As New GalaxyTrackDataClient
+        Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
         ' If the call throws, this placeholder is returned with an empty message, so this method
         ' never returns Nothing.
         Dim response As New CoreAuthResponse(ErrorCode.StationNotReady, "")
@@ -68,7 +68,7 @@ Friend NotInheritable Class CoreClient
         Dim response As New TagLookupReply(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
-            client = New GalaxyTrackDataClient
+            client = New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
             response = client.LookupEPCTagBySerialNumber_v2(stationKey, serialNumber)
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
@@ -87,7 +87,7 @@ Friend NotInheritable Class CoreClient
         Dim response As New CoreResponse(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
-            client = New GalaxyTrackDataClient
+            client = New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
             response = client.LogInventoryObservation_v2(stationKey, observation)
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
@@ -104,7 +104,7 @@ Friend NotInheritable Class CoreClient
         Dim client As GalaxyTrackDataClient = Nothing
         Dim result As Boolean = False
         Try
-            client = New GalaxyTrackDataClient
+            client = New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
             version = client.GetVersion()
             result = True
         Catch e As Exception
@@ -113,7 +113,7 @@ Friend NotInheritable Class CoreClient
         Finally
             client = Nothing
         End Try
-        _hasError = result
+        _hasError = Not result
         Return result
     End Function
 
@@ -121,7 +121,7 @@ Friend NotInheritable Class CoreClient
         Dim response As New CoreResponse(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
-            client = New GalaxyTrackDataClient
+            client = New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
             response = client.SetStationStatus_v2(stationKey, status)
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
@@ -138,7 +138,7 @@ Friend NotInheritable Class CoreClient
         ' This stays Nothing when the call throws, so callers must check HasError before using the
         ' result.
         Dim response As CoreResponse = Nothing
-        Dim client As New GalaxyTrackDataClient
+        Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
         Dim failed As Boolean = False
         Try
             ' Unlike the other reporting calls, this one does not sync the device clock.
@@ -154,7 +154,7 @@ Friend NotInheritable Class CoreClient
     End Function
 
     Public Function StationLogOn() As StationReply
-        Dim client As New GalaxyTrackDataClient
+        Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
         Dim failed As Boolean = False
         ' Nothing is returned when the logon call throws.
         Dim response As StationReply = Nothing
@@ -171,7 +171,7 @@ Friend NotInheritable Class CoreClient
     End Function
 
     Public Function DisconnectSpoolManager(ByVal stationKey As String) As Boolean
-        Dim client As New GalaxyTrackDataClient
+        Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
         Dim failed As Boolean = False
         Try
             client.StationLogOff_v2(stationKey)
