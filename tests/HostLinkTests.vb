@@ -145,6 +145,47 @@ Public Class HostLinkTests
     End Sub
 
     <Fact>
+    Public Sub ObservationTheServerRefusesDoesNotHoldUpTheQueue()
+        StartConnected()
+        m_Core.LogTagObservation(New TagObservation(Date.Now, "", "Init", 0, 1, TagObservation.ObservationType.Initialize))
+        Dim obs As TagObservation = NewObservation("H123461")
+        m_Core.LogTagObservation(obs)
+        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
+    End Sub
+
+    <Fact>
+    Public Sub ObservationTheServerRefusesDoesNotHoldUpTheSpool()
+        StartConnected()
+        m_Server.Stop()
+        m_Core.LogTagObservation(New TagObservation(Date.Now.AddMinutes(-1), "", "Init", 0, 1, TagObservation.ObservationType.Initialize))
+        Dim obs As TagObservation = NewObservation("H123462")
+        m_Core.LogTagObservation(obs)
+        Assert.True(WaitFor(Function() m_Stored >= 2))
+        m_Server = StartServer()
+        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
+        Assert.True(WaitFor(Function() m_Core.TagObservationCount = 0))
+    End Sub
+
+    <Fact>
+    Public Sub ObservationQueuedAtShutdownIsSentAfterTheNextStart()
+        Dim obs As TagObservation = NewObservation("H123463")
+        Dim core As New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)), Station)
+        core.LogTagObservation(obs)
+        core.Start()
+        core.ShutdownWithWait()
+        StartConnected()
+        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
+    End Sub
+
+    <Fact>
+    Public Sub CoreClientCallsTheAddressItIsGivenAndReportsNoErrorOnSuccess()
+        Dim client As New A.CoreClient(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)))
+        Dim version As String = Nothing
+        Assert.True(client.GetVersion(version))
+        Assert.False(client.HasError)
+    End Sub
+
+    <Fact>
     Public Sub ServerFaultBecomesCFFaultException()
         Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding(), _
             New ServiceModel.EndpointAddress(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)))

@@ -113,7 +113,14 @@ Public Class GalaxyTrackServer
                 Case "LogTagObservation_v2"
                     Dim rq As LogTagObservation_v2Request = Read(Of LogTagObservation_v2Request)(request)
                     Dim reply As New CoreResponse()
-                    If CheckToken(rq.AuthToken, reply) Then TagObservations.Add(rq.TagObs)
+                    If CheckToken(rq.AuthToken, reply) Then
+                        ' An observation of no tag can't be stored: it is refused every time.
+                        If String.IsNullOrEmpty(rq.TagObs.EPCData) Then
+                            reply.SetError(GalaxyTrackData.ErrorCode.ImproperArgument, "Tag observation holds no EPC data")
+                        Else
+                            TagObservations.Add(rq.TagObs)
+                        End If
+                    End If
                     Return New LogTagObservation_v2Response(reply)
                 Case "LogInventoryObservation_v2"
                     Dim rq As LogInventoryObservation_v2Request = Read(Of LogInventoryObservation_v2Request)(request)

@@ -37,6 +37,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         ''' Starts as an error reply, so IsAuthorized is False until the first successful sign-in.
         ''' </summary>
         Private m_AuthReply As CoreAuthResponse = New CoreAuthResponse(GalaxyTrackData.ErrorCode.ObjectNotFound, "")
+        Private ReadOnly m_AuthLock As New Object
         Private m_AuthToken As String
         Private m_LastErrorCode As GalaxyTrackData.ErrorCode = GalaxyTrackData.ErrorCode.None
         Private m_LastErrorMessage As String = ""
@@ -124,8 +125,9 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
         Public ReadOnly Property UpTime() As TimeSpan
             Get
-                ' Abs keeps the span from going negative if the tick count wraps.
-                Return TimeSpan.FromMilliseconds(Math.Abs(Environment2.TickCount))
+                ' The tick count is read as unsigned, so it keeps counting past Int32.MaxValue (about
+                ' 24.8 days) up to its wrap at about 49.7 days.
+                Return TimeSpan.FromMilliseconds(Environment2.TickCount And &HFFFFFFFFL)
             End Get
         End Property
 
@@ -208,7 +210,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
             Try
                 If IsAuthorized() Then
                     reply = m_CoreClient.SendInventoryObservation(m_AuthToken, InventoryObs)
-                    If reply.ErrCode = GalaxyTrackData.ErrorCode.AuthTokenInvalid Then
+                    If reply IsNot Nothing AndAlso reply.ErrCode = GalaxyTrackData.ErrorCode.AuthTokenInvalid Then
                         If RefreshAuthorization() Then
                             reply = m_CoreClient.SendInventoryObservation(m_AuthToken, InventoryObs)
                         End If
@@ -354,11 +356,15 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                         NumFailedTries += 1
                                         Dim reply As CoreResponse = Nothing
                                         If StoreTagObservation(ObsToStore, reply) Then
-                                            ' An observation leaves the spool only after the
-                                            ' server accepted it; a failed one stays at the head
-                                            ' for the next pass.
+                                            ' An observation leaves the spool once the server
+                                            ' accepted it; one that did not reach the server stays
+                                            ' at the head for the next pass.
                                             m_SpoolManager.Remove(ObsToStore.IdentKey)
                                             RaiseEvent TagObservationSent(Me, m_SpoolManager.Size)
+                                        ElseIf Not reply.IsTxError AndAlso IsAuthorized() Then
+                                            ' The signed-in server answered and refused it: it
+                                            ' would refuse it on every pass, so it is dropped.
+                                            m_SpoolManager.Remove(ObsToStore.IdentKey)
                                         End If
                                     End If
                                 End While
@@ -367,11 +373,14 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                 While Not m_Observations.IsEmpty AndAlso NumFailedTries <= 100
                                     NumFailedTries += 1
                                     Dim reply As CoreResponse = Nothing
-                                    ' Peek before Dequeue keeps a rejected observation at the head
-                                    ' of the queue.
+                                    ' Peek before Dequeue keeps an observation that did not reach
+                                    ' the server at the head of the queue.
                                     If StoreTagObservation(m_Observations.Peek(), reply) Then
                                         m_Observations.Dequeue()
                                         RaiseEvent TagObservationSent(Me, m_SpoolManager.Size)
+                                    ElseIf Not reply.IsTxError AndAlso IsAuthorized() Then
+                                        ' Refused by the signed-in server: dropped, as in the spool.
+                                        m_Observations.Dequeue()
                                     End If
                                 End While
 
@@ -415,8 +424,11 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
             Loop Until DoExit
 
-            ' Disconnect runs before the spool is closed at shutdown.
+            ' Disconnect runs before the spool is closed at shutdown. Observations still queued go
+            ' to the spool, to be sent after the next start.
             Disconnect()
+
+            StoreObservationsToSpool(m_Observations.Count)
 
             m_SpoolManager.Close()
 
@@ -488,7 +500,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         ''' True only when the last sign-in reply exists and carries no error.
         ''' </summary>
         Public Function IsAuthorized() As Boolean
-            SyncLock m_AuthReply
+            SyncLock m_AuthLock
                 Return If(Not m_AuthReply Is Nothing AndAlso _
                            Not m_AuthReply.IsError, _
                            True, _
@@ -498,19 +510,21 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         End Function
 
         ''' <summary>
-        ''' One sign-in call. Any exception is swallowed and gives False, and the token and last
-        ''' error then keep their earlier values.
+        ''' One sign-in call. Any exception is swallowed and gives False; the sign-in reply is then
+        ''' Nothing (no reply), so IsAuthorized is False until a sign-in succeeds, while the token and
+        ''' last error keep their earlier values.
         ''' </summary>
         Private Function RefreshAuthorization() As Boolean
             Dim bReconnected As Boolean = False
             Try
-                SyncLock m_AuthReply
+                SyncLock m_AuthLock
                     m_AuthReply = m_CoreClient.CoreReconnectByBase64SerialNumber(m_SerialNumber)
                     bReconnected = Not m_AuthReply.IsError
                     m_AuthToken = m_AuthReply.AuthToken
                     SaveLastCoreError(m_AuthReply)
                 End SyncLock
             Catch ex As Exception
+                m_AuthReply = Nothing
             End Try
             Return bReconnected
         End Function
