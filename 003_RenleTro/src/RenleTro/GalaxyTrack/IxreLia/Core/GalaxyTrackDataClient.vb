@@ -426,14 +426,15 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
             MyBase.ApplyProtection("http://tempuri.org/IGalaxyTrackData/LogInventoryObservation", req.IncomingEncryptionParts, True)
             MyBase.ApplyProtection("http://tempuri.org/IGalaxyTrackData/LookupEPCTagBySerialNumber", req.IncomingSignatureParts, True)
             MyBase.ApplyProtection("http://tempuri.org/IGalaxyTrackData/LookupEPCTagBySerialNumber", req.IncomingEncryptionParts, True)
-            ' Without WS-Addressing in the message version, only the GetVersion reply action is
-            ' added to the outgoing signature and encryption parts. Every other reply action, and
-            ' the UNKNOWN_ACTION_RESPONSE key, is added only in the Else branch. The binding from
-            ' CreateDefaultBinding uses MessageVersion.Soap11, which carries
-            ' AddressingVersion.None, so a client built with it would take this first branch.
+            ' Without WS-Addressing in the message version, replies carry no action to key on, so
+            ' the wildcard action "*" puts every reply under the outgoing signature and encryption
+            ' parts. With addressing, each reply action, and the UNKNOWN_ACTION_RESPONSE key, is
+            ' added by name in the Else branch. The binding from CreateDefaultBinding uses
+            ' MessageVersion.Soap11, which carries AddressingVersion.None, so a client built with it
+            ' would take this first branch.
             If (val.MessageVersion.Addressing Is System.ServiceModel.Channels.AddressingVersion.None) Then
-                MyBase.ApplyProtection("http://tempuri.org/IGalaxyTrackData/GetVersionResponse", req.OutgoingSignatureParts, True)
-                MyBase.ApplyProtection("http://tempuri.org/IGalaxyTrackData/GetVersionResponse", req.OutgoingEncryptionParts, True)
+                MyBase.ApplyProtection("*", req.OutgoingSignatureParts, True)
+                MyBase.ApplyProtection("*", req.OutgoingEncryptionParts, True)
             Else
                 MyBase.ApplyProtection("http://tempuri.org/IGalaxyTrackData/GetVersionResponse", req.OutgoingSignatureParts, True)
                 MyBase.ApplyProtection("http://tempuri.org/IGalaxyTrackData/GetVersionResponse", req.OutgoingEncryptionParts, True)
