@@ -124,7 +124,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 	''' This gets returned by most Web Service calls for Status only
 	''' </summary>
 	''' <remarks></remarks>
-	<Serializable(), RenleTro.Diagnostics.DebuggerDisplay("ToString(),nq}"), CLSCompliant(False), XmlTypeAttribute([Namespace]:="http://schemas.datacontract.org/2004/07/RenleTro.GalaxyTrack.IxreLia.Core")> _
+	<Serializable(), RenleTro.Diagnostics.DebuggerDisplay("{ToString(),nq}"), CLSCompliant(False), XmlTypeAttribute([Namespace]:="http://schemas.datacontract.org/2004/07/RenleTro.GalaxyTrack.IxreLia.Core")> _
 	Public Class CoreResponse
 		Inherits CoreMessage
 
@@ -275,7 +275,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 		'/// When the object is called via a ToString() it will name itself accordingly
 		'/// </summary>
 		Public Overrides Function ToString() As String
-			Const [Format] As String = "{0}"
+			Const [Format] As String = "{0}; {1}; {2}; {3}; {4}; {5}"
 			Dim oFields(5) As Object
 			oFields(0) = Me.InventoryId
 			oFields(1) = Me.SerialNumber
@@ -630,8 +630,8 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
 
         ''' <summary>
-        ''' For example, TimeSpan(1, 2, 3, 4, 500) gives "PT1D2H3M4.500S". Each part is written even
-        ''' when it is zero, so TimeSpan.Zero gives "PT0D0H0M0.0S".
+        ''' For example, TimeSpan(1, 2, 3, 4, 5) gives "PT1D2H3M4.005S". Each part is written even
+        ''' when it is zero, so TimeSpan.Zero gives "PT0D0H0M0.000S".
         ''' </summary>
         Public Function GetDurationString(UpTime As TimeSpan) As String
             Return "PT" & _
@@ -639,7 +639,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                 UpTime.Hours.ToString() & "H" & _
                 UpTime.Minutes.ToString() & "M" & _
                 CType(UpTime.Seconds, String) & "." & _
-                CType(UpTime.Milliseconds, String) & "S"
+                UpTime.Milliseconds.ToString("000") & "S"
         End Function
 		''' <summary>
 		'''  When the object is called via a ToString() it will name itself accordingly

@@ -80,6 +80,7 @@ Public Class HostControl
     End Function
 
     Public Sub Restart(HostUri As Uri, HostDBConnectionString As String)
+        If _GalaxyTrackClient IsNot Nothing AndAlso _GalaxyTrackClient.IsOpen Then _GalaxyTrackClient.Close()
         _GalaxyTrackClient = Nothing
         _GalaxyTrackClient = New GalaxyTrackDataClientWrapper(HostUri)
         _hostUri = HostUri
@@ -99,7 +100,7 @@ Public Class HostControl
 
     Public ReadOnly Property UpTime As TimeSpan
         Get
-            Return TimeSpan.FromMilliseconds(Math.Abs(OpenNETCF.Environment2.TickCount))
+            Return TimeSpan.FromMilliseconds(OpenNETCF.Environment2.TickCount And &HFFFFFFFFL)
         End Get
     End Property
 
@@ -305,9 +306,11 @@ Public Class HostControl
                     If lookDateTime.CompareTo(LookNextDateTime) > 0 Then
                         LoopExit = True
                         If _GalaxyTrackClient.IsOpen Then
-                            If Not _GalaxyTrackClient.SendStationControlMessage(Me.UpTime, _stationIsEnabled, _readerIsRunning, _readerIsOnline) Then
-                                StayConnected = False
-                            End If
+                            SyncLock _wakeupMonitorHandle
+                                If Not _GalaxyTrackClient.SendStationControlMessage(Me.UpTime, _stationIsEnabled, _readerIsRunning, _readerIsOnline) Then
+                                    StayConnected = False
+                                End If
+                            End SyncLock
                         End If
                     End If
                 Loop Until LoopExit
@@ -317,8 +320,12 @@ Public Class HostControl
             End Try
         Loop Until Shutdown
 
-        ' The connection is closed before the persister's database.
+        ' The connection is closed before the persister's database. Observations still buffered
+        ' are stored in it before it closes, to be sent after the next start.
         If _GalaxyTrackClient.IsOpen Then _GalaxyTrackClient.Close()
+        While Not _tagObsBuffer.IsEmpty
+            _tagObsPersister.StoreTagObservation(_tagObsBuffer.Dequeue())
+        End While
         _tagObsPersister.CloseDB()
 
     End Sub

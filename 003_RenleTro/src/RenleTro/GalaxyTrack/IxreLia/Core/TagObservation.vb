@@ -263,17 +263,20 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
         Public ReadOnly Property ReadLocation() As String
             Get
-                If (StationName.Length > 100) Then
-                    StationName = StationName.Substring(0, 100)
+                ' Local copies: reading the location leaves the observation's fields as they are.
+                Dim name As String = If(StationName, "")
+                If (name.Length > 100) Then
+                    name = name.Substring(0, 100)
                 End If
 
-                If (Antenna >= 100) Then
-                    Antenna = 0
+                Dim ant As Integer = Antenna
+                If (ant >= 100) Then
+                    ant = 0
                 End If
 
                 ' Example: StationName "Quality" with Antenna 3 gives "Quality 3". The station
                 ' name is cut to 100 characters, and an antenna of 100 or more is shown as 0.
-                Return String.Format("{0} {1}", StationName, Antenna Mod 100)
+                Return String.Format("{0} {1}", name, ant Mod 100)
             End Get
         End Property
 

@@ -218,11 +218,12 @@ Friend NotInheritable Class TagObservationStore
             Try
                 tables = New List(Of String)
 
-                Dim reader As IDataReader = Me.ExecuteQuery("select table_name from information_schema.tables")
+                Using reader As IDataReader = Me.ExecuteQuery("select table_name from information_schema.tables")
 
-                While reader.Read()
-                    tables.Add(SqlConnectionManager.GetStringValue(reader("TABLE_NAME"), ""))
-                End While
+                    While reader.Read()
+                        tables.Add(SqlConnectionManager.GetStringValue(reader("TABLE_NAME"), ""))
+                    End While
+                End Using
 
                 success = True
 
@@ -247,11 +248,12 @@ Friend NotInheritable Class TagObservationStore
             Try
                 Columns = New List(Of String)
 
-                Dim reader As IDataReader = Me.ExecuteQuery(String.Format("select column_name from information_schema.columns where table_name={0}", SqlConnectionManager.AsValueString(tableName, -1, True)))
+                Using reader As IDataReader = Me.ExecuteQuery(String.Format("select column_name from information_schema.columns where table_name={0}", SqlConnectionManager.AsValueString(tableName, -1, True)))
 
-                While reader.Read()
-                    Columns.Add(SqlConnectionManager.GetStringValue(reader("COLUMN_NAME"), "", True))
-                End While
+                    While reader.Read()
+                        Columns.Add(SqlConnectionManager.GetStringValue(reader("COLUMN_NAME"), "", True))
+                    End While
+                End Using
 
                 success = True
 
@@ -295,6 +297,8 @@ Friend NotInheritable Class TagObservationStore
                             End Try
                         End If
                     Next
+                Else
+                    success = False
                 End If
                 Return success
 
