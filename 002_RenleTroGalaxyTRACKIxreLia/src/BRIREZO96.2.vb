@@ -112,9 +112,10 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
             ' say they include a date but it is not valid, fine, but if invalid format, then exception
             Dim md As DateTime = Nothing
             Try
-                ' Parsing uses the fixed yyyy-MM-dd layout; dates that are well formed but out
-                ' of range are rejected later by EncodeMfrDate through the MfrDate setter.
-                md = DateTime.ParseExact(MfrDateString, "yyyy-MM-dd", Nothing, Globalization.DateTimeStyles.None)
+                ' Parsing uses the yyyy-M-d layout, which takes a month and day of one or two
+                ' digits as MfrDateRegex does; dates that are well formed but out of range are
+                ' rejected later by EncodeMfrDate through the MfrDate setter.
+                md = DateTime.ParseExact(MfrDateString, "yyyy-M-d", Nothing, Globalization.DateTimeStyles.None)
             Catch ex As Exception
                 ' Any parse failure is reported as an invalid field, naming the date
                 ' component.
@@ -459,6 +460,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         Dim AFI As Byte = Functions.GetAFIFromPC(Gen2PC)
         Try
             Dim FilterValue As BRIREZO96.FilterValues = BRIREZO96.AFIToFilterValue(AFI)
+            If FilterValueToAFI(FilterValue) <> AFI OrElse FilterValue > FilterValues.Pallet Then Return False
         Catch ex As Exception
             Return False
         End Try
@@ -521,9 +523,9 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         dy = MinMfrYear + year
 
         ddd = CInt(EncodedMfrDate And MfrDate_DayMask)   ' julian day value
-        ' A year has 366 days only when it is a leap year, so day 366 passes for 2016 and
-        ' fails for 2015.
-        If ddd > CInt(IIf(DateTime.IsLeapYear(dy), 366, 365)) Then
+        ' Day 0 fails; a year has 366 days only when it is a leap year, so day 366 passes for
+        ' 2016 and fails for 2015.
+        If ddd < 1 OrElse ddd > CInt(IIf(DateTime.IsLeapYear(dy), 366, 365)) Then
             Ok = False
         End If
 
@@ -536,7 +538,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         Dim dy As Integer = MinMfrYear + year
 
         Dim ddd As Integer = CInt(EncodedMfrDate And MfrDate_DayMask)   ' julian day value
-        If ddd > CInt(IIf(DateTime.IsLeapYear(dy), 366, 365)) Then
+        If ddd < 1 OrElse ddd > CInt(IIf(DateTime.IsLeapYear(dy), 366, 365)) Then
             Throw New EPCFieldInvalidException(BRIREZO96.EncodingScheme, BRIREZO96.MfrDateComponentName, EncodedMfrDate, "Invalid julian date")
         End If
 
@@ -617,7 +619,8 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         Dim ich As Byte = CType((EncodedSerialNumber >> BRIREZO96.SerialNumericValueNumBits) And &HFF, Byte) ' works since ULng up to 2^Num-1 Byte.MaxValue
         Dim ch As Char = ChrW(ich)
         Dim lSerialNumeric As UInt64 = (EncodedSerialNumber And SerialNumericMask)
-        If Char.IsLetter(ch) Then
+        ' As in DecodeSerialNumber, any nonzero alpha byte must be A..Z.
+        If ich <> 0 Then
 
             If ich < MinSerialAlphaCodeValue Or MaxSerialAlphaCodeValue < ich Then Ok = False
             If lSerialNumeric < MinSerialNumericValue Or MaxSerialNumericValue < lSerialNumeric Then Ok = False

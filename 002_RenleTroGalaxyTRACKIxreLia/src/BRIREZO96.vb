@@ -27,9 +27,10 @@ Imports RenleTro.Utility
             Dim MfrDate As New Date
 
             Try
-                ' Uses the exact format yyyy-MM-dd with the current culture. Any parse failure
-                ' surfaces as EPCFieldInvalidException naming the date field.
-                MfrDate = Date.ParseExact(MfrDateString, MfrDateFormat, Nothing, Globalization.DateTimeStyles.None)
+                ' Uses the exact format yyyy-M-d, which takes a month and day of one or two digits
+                ' as the URI pattern does. Any parse failure surfaces as EPCFieldInvalidException
+                ' naming the date field.
+                MfrDate = Date.ParseExact(MfrDateString, "yyyy-M-d", Nothing, Globalization.DateTimeStyles.None)
             Catch ex As Exception
                 Throw New EPCFieldInvalidException(EncodingScheme, NameOf(mfrDate).RemoveQuotes, MfrDateString)
             End Try
@@ -330,6 +331,7 @@ Imports RenleTro.Utility
 
         Try
             Dim ft As FilterValues = AFIToFilterValue(afi)
+            If FilterValueToAFI(ft) <> afi OrElse ft > FilterValues.Pallet Then Return False
         Catch ex As Exception
             restOK = False
             Return restOK
@@ -389,9 +391,9 @@ Imports RenleTro.Utility
         Dim Year As Integer = BaseYear + YearOffset
         Day = EncodedMfrDate And &H1FF
 
-        ' Rejects day numbers beyond the length of the decoded year: 366 is valid only when
-        ' Date.IsLeapYear says so.
-        Select Case Day > CInt(IIf(Date.IsLeapYear(Year), 366, 365))
+        ' Rejects day 0 and day numbers beyond the length of the decoded year: 366 is valid
+        ' only when Date.IsLeapYear says so.
+        Select Case Day < 1 OrElse Day > CInt(IIf(Date.IsLeapYear(Year), 366, 365))
             Case True : IsValid = False
         End Select
 
@@ -405,7 +407,7 @@ Imports RenleTro.Utility
         Dim Year As Integer = BaseYear + YearOffset
         Day = EncodedMfrDate And &H1FF
 
-        Select Case Day > CInt(IIf(Date.IsLeapYear(Year), 366, 365))
+        Select Case Day < 1 OrElse Day > CInt(IIf(Date.IsLeapYear(Year), 366, 365))
             Case True : Throw New EPCFieldInvalidException(EncodingScheme, NameOf(mfrDate).RemoveQuotes, EncodedMfrDate, Day.ToString)
         End Select
 
@@ -472,7 +474,8 @@ Imports RenleTro.Utility
         Dim AlphaCode As Char = ChrW(AlphaCodeValue)
         Dim NumericValue As UInt64 = EncodedSerialNumber And SerialNumericValueMask
 
-        If Char.IsLetter(AlphaCode) = True Then
+        ' As in DecodeSerialNumber, any nonzero alpha byte must be A..Z.
+        If AlphaCodeValue <> 0 Then
             If AlphaCodeValue < MinSerialAlphaCodeValue OrElse MaxSerialAlphaCodeValue < AlphaCodeValue Then IsValid = False
             If NumericValue < MinSerialNumericValue Or MaxSerialNumericValue < NumericValue Then IsValid = False
         Else

@@ -36,9 +36,8 @@ Public Class BRIREZO96Factory : Inherits NonEPCTagSubFactory
     End Function
 
     Public Overrides Function IsValidTagEncoding(ByVal Uri As String) As Boolean
-        ' Only the short form without the urn prefix matches, and any tag type passes this
-        ' check, not just this one.
-        Return Regex.IsMatch(Uri, MelleLioTag.UriMelleLioTagEncodingRegexPatternTagShort)
+        ' Only a BRIREZO-96 tag URI matches, so other tag types go to their own factories.
+        Return Regex.IsMatch(Uri, BRIREZO96.UriRegexPatternTag)
     End Function
 
     ''' <summary>
