@@ -11,12 +11,12 @@ Imports System.ServiceModel
 
     ''' <summary>
     ''' XmlSerializer calls this on deserialization, then overwrites the fields present in the
-    ''' XML. A reply missing ErrCode therefore reads as NoError, and a missing CurrentTime keeps
+    ''' XML. A reply missing ErrCode therefore reads as Success, and a missing CurrentTime keeps
     ''' the local time of receipt.
     ''' </summary>
     Sub New()
         CurrentTime = Date.Now
-        ErrCode = GalaxyTrackData.ErrorCode.NoError
+        ErrCode = GalaxyTrackData.ErrorCode.Success
         ErrMsg = ""
     End Sub
 
@@ -53,18 +53,18 @@ Imports System.ServiceModel
     '' </summary>
     Public ReadOnly Property IsError() As Boolean
         Get
-            Return Convert.ToBoolean(ErrCode <> GalaxyTrackData.ErrorCode.NoError)
+            Return Convert.ToBoolean(ErrCode <> GalaxyTrackData.ErrorCode.Success)
         End Get
     End Property
 
     '' <summary>
-    '' Read Only Flag that indicates whether the Error Code lies below NoError.
+    '' Read Only Flag that indicates whether the Error Code lies below Success.
     '' </summary>
     Public ReadOnly Property IsTxError() As Boolean
         Get
-            ' This relies on the enum order. Only codes numerically below NoError count as
+            ' This relies on the enum order. Only codes numerically below Success count as
             ' transmission errors. Codes above it still make IsError true.
-            Return Convert.ToBoolean(ErrCode < GalaxyTrackData.ErrorCode.NoError)
+            Return Convert.ToBoolean(ErrCode < GalaxyTrackData.ErrorCode.Success)
         End Get
     End Property
 

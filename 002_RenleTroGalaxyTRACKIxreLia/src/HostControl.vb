@@ -79,6 +79,10 @@ Imports RenleTro.Threading
     End Function
 
     Public Sub Restart(ByVal HostUri As Uri, ByVal HostDBConnectionString As String)
+        ' The old link ends its host session before it is replaced.
+        If mProviderLink.IsRunning Then
+            Dim station As StationReply = mProviderLink.Disconnect
+        End If
         mProviderLink = Nothing
         mProviderLink = New CoreProviderLink(HostUri)
     End Sub

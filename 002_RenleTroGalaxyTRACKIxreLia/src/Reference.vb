@@ -382,13 +382,13 @@ Public Class GalaxyTrackDataClient
                 true)
         CFClientBase(Of IGalaxyTrackData).ApplyProtection("urn:RenleTro/GalaxyTrack/IxreLia:StationLogOff", Info.IncomingEncryptionParts,  _
                 true)
-        ' Without addressing, only GetVersionResponse gets outgoing parts. With addressing,
-        ' every reply action does. A new operation needs its request action in the incoming
-        ' list above and its reply action in the Else list.
+        ' Without addressing a reply carries no action, so the wildcard action covers every
+        ' reply. With addressing, each reply action is listed. A new operation needs its request
+        ' action in the incoming list above and its reply action in the Else list.
         If (remoteBinding.MessageVersion.Addressing Is System.ServiceModel.Channels.AddressingVersion.None) Then
-            CFClientBase(Of IGalaxyTrackData).ApplyProtection("urn:RenleTro/GalaxyTrack/IxreLia:GetVersionResponse", Info.OutgoingSignatureParts,  _
+            CFClientBase(Of IGalaxyTrackData).ApplyProtection("*", Info.OutgoingSignatureParts,  _
                     true)
-            CFClientBase(Of IGalaxyTrackData).ApplyProtection("urn:RenleTro/GalaxyTrack/IxreLia:GetVersionResponse", Info.OutgoingEncryptionParts,  _
+            CFClientBase(Of IGalaxyTrackData).ApplyProtection("*", Info.OutgoingEncryptionParts,  _
                     true)
         Else
             CFClientBase(Of IGalaxyTrackData).ApplyProtection("urn:RenleTro/GalaxyTrack/IxreLia:GetVersionResponse", Info.OutgoingSignatureParts,  _

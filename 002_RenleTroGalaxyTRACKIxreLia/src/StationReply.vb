@@ -38,6 +38,6 @@ Public Class StationReply
         If IsError Then
             Return "" & ErrMsg
         End If
-        Return String.Format("", StationName, StationDescription, StationIPAddress, StationAlias, License)
+        Return String.Format("Name=[{0}] Desc=[{1}] IPAddress=[{2}] Alias=[{3}] License=[{4}]", StationName, StationDescription, StationIPAddress, StationAlias, License)
     End Function
 End Class
