@@ -101,9 +101,9 @@ Imports RenleTro.Threading
 
     Public ReadOnly Property UpTime() As TimeSpan
         Get
-            ' This is the system tick count, not the time since ThreadMain started. Math.Abs keeps
-            ' the span non-negative once the Integer tick count turns negative.
-            Return TimeSpan.FromMilliseconds(Math.Abs(OpenNETCF.Environment2.TickCount))
+            ' This is the system tick count, not the time since ThreadMain started. It is read as
+            ' unsigned, so it keeps counting past Int32.MaxValue (about 24.8 days).
+            Return TimeSpan.FromMilliseconds(OpenNETCF.Environment2.TickCount And &HFFFFFFFFL)
         End Get
     End Property
 
@@ -288,9 +288,11 @@ Imports RenleTro.Threading
                         If DateAndTime.Now.CompareTo(tdWakeupTime) > 0 Then
                             fThreadNotified = True
                             If mProviderLink.IsRunning Then
-                                If Not mProviderLink.SendStationHealthReport(UpTime, mbHostCapabilityNegotiationComplete, mbStationIsRunning, mbReaderIsOnline) Then
-                                    fHostConnected = False
-                                End If
+                                SyncLock mevtConnectionChanged
+                                    If Not mProviderLink.SendStationHealthReport(UpTime, mbHostCapabilityNegotiationComplete, mbStationIsRunning, mbReaderIsOnline) Then
+                                        fHostConnected = False
+                                    End If
+                                End SyncLock
                             End If
                         End If
                     Loop While fThreadNotified = False
@@ -307,6 +309,10 @@ Imports RenleTro.Threading
             Dim station As StationReply = mProviderLink.Disconnect
         End If
 
+        ' Reads still in memory are staged, to be sent after the next start.
+        While Not mTagObsQueue.IsEmpty
+            mStagedTagObservations.Enqueue(mTagObsQueue.Dequeue())
+        End While
         mStagedTagObservations.Restart()
     End Sub
 #End Region
