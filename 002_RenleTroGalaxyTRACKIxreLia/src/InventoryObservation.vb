@@ -29,6 +29,6 @@ Imports System.Xml.Serialization
     End Sub
 
     Public Overrides Function ToString() As String
-        Return String.Format("", InventoryId, SerialNumber, ModelNumber, Quantity.ToString(), Location, ScanTimestamp.ToString())
+        Return String.Format("{0}; {1}; {2}; {3}; {4}; {5}", InventoryId, SerialNumber, ModelNumber, Quantity.ToString(), Location, ScanTimestamp.ToString())
     End Function
 End Class
