@@ -56,6 +56,7 @@ Public Class ReaderTests
         m_Ctrl.ClearAntennaConfiguration()
         m_Ctrl.SetAntennaConfiguration(1, 27.0, 33)
         AddHandler m_Ctrl.WriteDataResponse, Sub(c, ok, data, msg) m_Response = Tuple.Create(ok, data, msg)
+        AddHandler m_Ctrl.StatusChange, Sub(s, state) m_State = state
         m_Ctrl.Start()
         m_Ctrl.ClearAntennaConfiguration()
         m_Ctrl.SetAntennaConfiguration(1, 27.0, 33)
@@ -113,6 +114,27 @@ Public Class ReaderTests
         Assert.False(m_Response.Item1)
         Assert.Equal("TOO MANY TAGS DETECTED", m_Response.Item3)
         Assert.Equal(lines, IO.File.ReadAllLines(m_Field))
+    End Sub
+
+    ' The write is aimed at the tag's TID; a tag whose TID reads back empty fails the write.
+    <Fact>
+    Public Sub WriteTagOnATagWithoutATIDFails()
+        IO.File.WriteAllLines(m_Field, {FieldLine(Serial(1), 1).Split(" "c)(0) & " 00 1 -52 40"})
+        WriteTag(Serial(5))
+        Assert.True(WaitFor(Function() m_Response IsNot Nothing, 10000), "no write response")
+        Assert.False(m_Response.Item1)
+        Assert.Equal("TAG TID NOT READ", m_Response.Item3)
+    End Sub
+
+    ' The 64-bit tag's write fails and waits on its 2000 ms timer; a stop ends it without an answer.
+    <Fact>
+    Public Sub StoppedWriteAnswersNothingMore()
+        IO.File.WriteAllLines(m_Field, {"20001111222233334444 E2003412B0000001 1 -52 40"})
+        WriteTag(Serial(7))
+        Assert.True(WaitFor(Function() m_State = LLRPControl.CtrlState.WritingTag, 10000))
+        Threading.Thread.Sleep(300)
+        Assert.True(m_Ctrl.StopWriteTagWithWait())
+        Assert.False(WaitFor(Function() m_Response IsNot Nothing, 3000))
     End Sub
 
 End Class

@@ -280,7 +280,7 @@ Namespace GalaxyTrack_Mobile
                 Dim RxSensitivity As UShort = 0
                 FindClosestRxSensitivity( _
                     LookupRxSensitivity, RxSensitivityIndex, RxSensitivity)
-                RxSensitivity_dBm = Me.RxSensitivity_dBm(RxSensitivity)
+                RxSensitivity_dBm = ABSOLUTE_SENSITIVITY + RxSensitivity
             End Sub
 
             ''' <summary>
@@ -318,6 +318,8 @@ Namespace GalaxyTrack_Mobile
                     LowerIndex = Index
                     LowerSens = Sens
                 Next
+                RxSensitivityIndex = LowerIndex
+                RxSensitivity = LowerSens
             End Sub
 
             Public Function GetRxSensitivityIndex(ByVal RxSensitivity_dBm As Integer) As UShort
@@ -459,6 +461,8 @@ Namespace GalaxyTrack_Mobile
                     LowerIndex = Index
                     LowerPower = Power
                 Next
+                TxPowerIndex = LowerIndex
+                TxPower = LowerPower
             End Sub
 
             Public Function GetTxPowerIndex(ByVal TxPower_dBm As Double) As UShort
@@ -957,7 +961,7 @@ Namespace GalaxyTrack_Mobile
                             I += 1
                         Loop
 
-                        DropOut = CBool(1)
+                        DropOut = CBool(0)
                         WaitCheckTime = Now().AddMilliseconds(mWakeupInterval)
                         Do
                             For I = 0 To ShutdownWaitHandles.Count() - 1
@@ -967,8 +971,8 @@ Namespace GalaxyTrack_Mobile
                             ' GetSupportedVersion marks the controller Faulted and disconnects, so
                             ' the next pass reconnects.
                             If Now().CompareTo(WaitCheckTime) > 0 Then
+                                DropOut = CBool(1)
                                 If mLLRPComm.GetSupportedVersion(CType(1, UInt16), CType(1, UInt16)) = CBool(0) Then
-                                    DropOut = CBool(1)
                                     SetState(CtrlState.Faulted)
                                     DisconnectReader()
                                 End If
@@ -1181,7 +1185,7 @@ Namespace GalaxyTrack_Mobile
                                     mId = ArrayEx.AsString(Of Byte)(DeviceCap.ReaderID.ToArray(), "X2")
                                 Case IdentificationType.EPC
                                     ' ID is an EPC ...
-                                    mId = String.Format("EPC-{0}: ", DeviceCap.ReaderID.Count() * 8, _
+                                    mId = String.Format("EPC-{0}: {1}", DeviceCap.ReaderID.Count() * 8, _
                                         ArrayEx.AsString(Of Byte)(DeviceCap.ReaderID.ToArray(), "X2", ""))
                                 Case Else
                                     ' ID is ASCII ...
@@ -1971,6 +1975,9 @@ Namespace GalaxyTrack_Mobile
 
             If TagList.Count() = 0 Then
                 Me.mCommandQueue.Enqueue(New CtrlEvent(CtrlEventId.TagWriteFailed, "WRONG NUMBER OF TAGS DETECTED"))
+            ElseIf TagList(0).SerializedTIDAsBytes Is Nothing Then
+                ' The write is aimed at the tag's TID, so a tag whose TID read failed fails the write.
+                Me.mCommandQueue.Enqueue(New CtrlEvent(CtrlEventId.TagWriteFailed, "TAG TID NOT READ"))
             Else
                 ' Specs are deleted first so the fixed ids can be added again.
                 Dim RetVal = Me.DeleteAllSpecs()
@@ -2091,7 +2098,7 @@ Namespace GalaxyTrack_Mobile
             Dim RetVal = Me.DeleteAllSpecs()
 
             ' Create a new ROSpec
-            Me.mROSpec = Me.BuildROSpec(ReadTagReq.DurationTime_ms, CBool(0))
+            Me.mROSpec = Me.BuildROSpec(209, ReadTagReq.DurationTime_ms, CBool(0))
             RetVal = Me.mLLRPComm.AddROSpec(Me.mROSpec)
             RetVal = Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
             RetVal = Me.mLLRPComm.StartROSpec(Me.mROSpec.ROSpecID())
@@ -2109,6 +2116,8 @@ Namespace GalaxyTrack_Mobile
         Protected Sub HandleWriteTagStop()
             ' Delete any prior specs for the device ...
             Me.DeleteAllSpecs()
+            ' A stopped write answers no more: its timer would otherwise report "No Tag Found".
+            If Me.mWriteTagReq IsNot Nothing Then Me.mWriteTagReq.KillTimer()
             ' Signals StopWriteTagWithWait only after all specs are deleted.
             Me.mWriteTagStopped.Set()
         End Sub
