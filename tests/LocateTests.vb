@@ -16,6 +16,7 @@ Public Class LocateTests
     Private ReadOnly m_Server As GalaxyTrackServer
     Private ReadOnly m_Core As CoreControl
     Private m_Form As frmLocate
+    Private ReadOnly m_Tag As New BRIREZO96(BRIREZO96.FilterValues.SingleItem, Date.Today, "H223344")
 
     Public Sub New()
         Environment.SetEnvironmentVariable("GALAXYTRACK_TAGFIELD", m_TagField)
@@ -59,34 +60,69 @@ Public Class LocateTests
                       End Sub)
     End Sub
 
-    ' Beeps asked for in half a second (the controller is frmLocate's own).
-    Private Function BeepsInHalfASecond() As Integer
+    ' Beeps asked for in the given time (the controller is frmLocate's own).
+    Private Function BeepsIn(ByVal ms As Integer) As Integer
         Dim audio = DirectCast(GetType(frmLocate).GetField("m_AudioController", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(m_Form), Symbol.Audio.Controller)
         Dim n As Integer = audio.PlayCount
-        Thread.Sleep(500)
+        Thread.Sleep(ms)
         Return audio.PlayCount - n
     End Function
 
-    <Fact>
-    Public Sub LoggedSerialIsLocatedAtTheTagFieldsDistance()
-        Dim tag As New BRIREZO96(BRIREZO96.FilterValues.SingleItem, Date.Today, "H223344")
-        Dim obs As New TagObservation(Date.Now, tag, "Init", 0, 1, TagObservation.ObservationType.Initialize)
+    ' The tag in the tag field at a relative distance; the bar shows it once read.
+    Private Sub PlaceTag(ByVal distance As Integer)
+        IO.File.WriteAllText(m_TagField, "# PC+EPC TID antenna RSSI distance" & vbLf &
+                             m_Tag.GetHexStringFull().Replace(".", "") & " E2801105 1 -45 " & distance & vbLf)
+        Assert.True(WaitFor(Function() Bar() = distance, 30000), "proximity bar did not move")
+    End Sub
+
+    ' H223344 logged with the server, Locate pressed, its tag placed at the distance.
+    Private Sub LocateAt(ByVal distance As Integer)
+        Dim obs As New TagObservation(Date.Now, m_Tag, "Init", 0, 1, TagObservation.ObservationType.Initialize)
         Assert.True(m_Core.LogTagObservation(obs))
         Assert.True(WaitFor(Function()
                                 SyncLock m_Server ' the server updates its lists under this lock
                                     Return m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)
                                 End SyncLock
                             End Function, 30000))
-        IO.File.WriteAllText(m_TagField, "# PC+EPC TID antenna RSSI distance" & vbLf &
-                             tag.GetHexStringFull().Replace(".", "") & " E2801105 1 -45 42" & vbLf)
         ClickLocate("H223344")
-        Assert.Equal("Locating Spa: " & tag.GetDisplayString() & "...", Text("lblSpaTagStatus"))
-        Assert.True(WaitFor(Function() Bar() = 42, 30000), "proximity bar did not move")
-        ' Idle beeps every 4 s; a distance of 42 gives the shortest period.
-        Assert.True(BeepsInHalfASecond() > 20)
+        PlaceTag(distance)
+    End Sub
+
+    <Fact>
+    Public Sub LoggedSerialIsLocatedAtTheTagFieldsDistance()
+        LocateAt(42)
+        Assert.Equal("Locating Spa: " & m_Tag.GetDisplayString() & "...", Text("lblSpaTagStatus"))
+        ' Idle beeps every 4 s; a distance of 42 gives the shortest period, 1 s.
+        Assert.InRange(BeepsIn(2500), 2, 3)
         ClickLocate() ' Stop: no more reads, so the bar stays idle
         Thread.Sleep(1000)
         Assert.Equal(100, Bar())
+    End Sub
+
+    <Fact>
+    Public Sub LocatingAgainAfterStopBeepsAtTheDistancesPeriod()
+        LocateAt(42)
+        ClickLocate() ' Stop: back to the idle 4 s beep
+        ClickLocate() ' Locate again
+        PlaceTag(42)
+        Assert.InRange(BeepsIn(2500), 2, 3)
+    End Sub
+
+    ' A distance of 0 beeps every 6 s, whatever the reads; a closer tag then gets its own period.
+    <Fact>
+    Public Sub ZeroDistanceBeepsEverySixSecondsThenACloserTagGetsItsPeriod()
+        LocateAt(42)
+        PlaceTag(0)
+        Assert.InRange(BeepsIn(1000), 0, 1)
+        PlaceTag(42)
+        Assert.InRange(BeepsIn(2500), 2, 3)
+    End Sub
+
+    <Fact>
+    Public Sub StatusLabelIsWideEnoughAndClearOfTheOtherControls()
+        Dim label = m_Form.Controls("lblSpaTagStatus")
+        Assert.Empty(m_Form.Controls.Cast(Of Control)().Where(Function(c) c IsNot label AndAlso c.Bounds.IntersectsWith(label.Bounds)))
+        Assert.True(label.Width >= TextRenderer.MeasureText("Locating Spa...", label.Font).Width)
     End Sub
 
     <Fact>

@@ -69,9 +69,9 @@ Namespace GalaxyTrack_Mobile
             '
             'TagStatusLabel
             '
-            Me.TagStatusLabel.Location = New System.Drawing.Point(24, 16)
+            Me.TagStatusLabel.Location = New System.Drawing.Point(24, 144)
             Me.TagStatusLabel.Name = "lblSpaTagStatus"
-            Me.TagStatusLabel.Size = New System.Drawing.Size(14, 236)
+            Me.TagStatusLabel.Size = New System.Drawing.Size(192, 40)
             Me.TagStatusLabel.Text = "Locating Spa..."
             '
             'frmLocate

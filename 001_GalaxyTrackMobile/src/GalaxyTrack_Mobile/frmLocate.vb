@@ -13,7 +13,7 @@ Public Class frmLocate
     Private m_LastSerialNumber As String = Nothing
     Private m_FormValidator As RenleTro.Windows.Forms.FormValidator
     Private m_TagTimeoutTimer As System.Threading.Timer
-    Private m_LastRSSI As Integer = 8
+    Private m_LastRSSI As Integer = -1
 
     Public Sub New(ByVal HostCtrl As RenleTro.GalaxyTrack.IxreLia.Core.CoreControl)
         InitializeComponent()
@@ -29,6 +29,9 @@ Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
     AddHandler m_FormValidator.ControlValidated, AddressOf AppControlValidated
 
     Dim bConnected = ConnectToReader()
+    ' Without a connected reader Locate stays off, since TagLocationing.Perform would throw.
+    If Not bConnected Then TagStatusLabel.Text = "Reader not connected"
+    LocateButton.Enabled = bConnected AndAlso m_FormValidator.AllControlsAreValid()
     CreateAudioController()
 
     ' A due time of 0 with a 4000 ms period starts the idle beep at once, repeating every 4
@@ -123,8 +126,8 @@ Private Sub AppControlValidated(ByVal c As System.Windows.Forms.Control, ByVal b
     If m_FormValidator.IsControlValid(SerialTextBox) Then
         m_LastSerialNumber = SerialTextBox.Text
     End If
-    ' Locate is enabled only while every validated control passes.
-    LocateButton.Enabled = m_FormValidator.AllControlsAreValid()
+    ' Locate is enabled only while every validated control passes and the reader is connected.
+    LocateButton.Enabled = m_FormValidator.AllControlsAreValid() AndAlso m_reader IsNot Nothing AndAlso m_reader.IsConnected
 End Sub
 
 #End Region
@@ -173,6 +176,7 @@ Private Sub btnLocate_Click(ByVal sender As System.Object, ByVal e As System.Eve
         TagProximityBar.Value = 100
         ' This restores the idle 4 second beep after locating stops.
         m_TagTimeoutTimer.Change(0, 4000)
+        m_LastRSSI = -1
         SerialTextBox.SelectAll()
         SerialTextBox.Focus()
 
@@ -181,9 +185,9 @@ End Sub
 
 Private Function ParseScannerData(ByVal sPayload As String) As String
     ' Payloads of 23 characters or fewer are used whole. Longer ones drop their first two
-    ' characters and keep the next 23.
+    ' characters and keep at most the next 23.
     If sPayload.Length > 23 Then
-        sPayload = sPayload.Substring(2, 23)
+        sPayload = sPayload.Substring(2, Math.Min(23, sPayload.Length - 2))
     End If
 
     Dim iTotalSize = sPayload.Length
@@ -234,15 +238,18 @@ Private Sub m_reader_ReadNotify(ByVal sender As Object, ByVal args As Symbol.RFI
                 Dim percentInBuffer As Integer = 0
 
                 TagProximityBar.Value = nNewVal
-                ' Integer division makes the beep period in milliseconds 8 for a distance of 0 to
+                ' Integer division makes the beep period in seconds 8 for a distance of 0 to
                 ' 6, e.g. 5 \ 7 = 0 gives 8. Any distance of 7 or more gives 0 or less, e.g. 50 \
                 ' 7 = 7 gives -48, and the next check clamps that to 1.
                 percentInBuffer = 8 - (nNewVal \ 7) * 8
 
                 ' A relative distance of 0 slows the beep to every 6 seconds instead of using the
-                ' computed period.
+                ' computed period. It is cached as 0, which no computed period takes.
                 If nNewVal = 0 Then
-                    m_TagTimeoutTimer.Change(0, 6000)
+                    If m_LastRSSI <> 0 Then
+                        m_LastRSSI = 0
+                        m_TagTimeoutTimer.Change(0, 6000)
+                    End If
                 Else
 
                     If percentInBuffer < 1 Then
@@ -251,10 +258,10 @@ Private Sub m_reader_ReadNotify(ByVal sender As Object, ByVal args As Symbol.RFI
 
                     ' Change with a due time of 0 beeps at once and restarts the period, so it is
                     ' called only when the period differs. Otherwise every read would restart the
-                    ' beep.
+                    ' beep. m_LastRSSI is -1 while the idle period runs.
                     If m_LastRSSI <> percentInBuffer Then
                         m_LastRSSI = percentInBuffer
-                        m_TagTimeoutTimer.Change(0, percentInBuffer)
+                        m_TagTimeoutTimer.Change(0, percentInBuffer * 1000)
                     End If
 
                 End If
@@ -308,6 +315,7 @@ End Sub
         TagTimeoutTimer.Enabled = False
 
         Dim changed = m_TagTimeoutTimer.Change(0, 4000)
+        m_LastRSSI = -1
         TagProximityBar.Value = 100
     End Sub
 
