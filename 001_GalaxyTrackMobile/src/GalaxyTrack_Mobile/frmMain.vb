@@ -83,6 +83,7 @@ Public Class frmMain
 
             '* Remove UI logic event handlers, such that the UI components can be reclaimed
             RemoveHandler coreCtl.ConnectionStatusChanged, AddressOf TRAN_OnOnlineStatusChanged
+            RemoveHandler coreCtl.AuthenticationChanged, AddressOf TRAN_OnAuthChanged
             RemoveHandler coreCtl.TagObservationSent, AddressOf TRAN_OnTagSent
             RemoveHandler coreCtl.TagObservationStored, AddressOf TRAN_OnTagCountChanged
 

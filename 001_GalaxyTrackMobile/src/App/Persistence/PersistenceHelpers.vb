@@ -59,10 +59,11 @@ Friend Module PersistenceHelpers
                 End Using
             Else
                 AddDefaultExclusions(items)
+                SaveExclusionList(items)
             End If
         Catch ex As Exception
             Logger.AppLogger.LogMsg(LogLevel.Error, "Crashed loading ReadExclusionList.txt file. [{0}]{1}", filePath, ex.Message)
-            'just create default list
+            'just create default list; the file is left as it is, so no entry is lost
             AddDefaultExclusions(items)
         End Try
         Return items
@@ -106,10 +107,6 @@ Friend Module PersistenceHelpers
         items.Add("000000000000")
         items.Add("111111111111")
         items.Add("FFFFFFFFFFFF")
-
-        ' This rewrites the whole file from the list, so after a read failure the file holds the
-        ' lines already read plus the defaults.
-        SaveExclusionList(items)
     End Sub
 End Module
 
