@@ -35,8 +35,12 @@ Public Class HostLinkTests
         Return server
     End Function
 
+    Private Function ServiceUri() As Uri
+        Return New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port))
+    End Function
+
     Private Sub StartCore(ByVal serial As String)
-        m_Core = New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)), serial)
+        m_Core = New CoreControl(ServiceUri(), serial)
         AddHandler m_Core.ConnectionStatusChanged, Sub(s, online)
                                                         m_Online = online
                                                         If Not online Then Threading.Interlocked.Increment(m_OfflineEvents)
@@ -169,7 +173,7 @@ Public Class HostLinkTests
     <Fact>
     Public Sub ObservationQueuedAtShutdownIsSentAfterTheNextStart()
         Dim obs As TagObservation = NewObservation("H123463")
-        Dim core As New CoreControl(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)), Station)
+        Dim core As New CoreControl(ServiceUri(), Station)
         core.LogTagObservation(obs)
         core.Start()
         core.ShutdownWithWait()
@@ -179,7 +183,7 @@ Public Class HostLinkTests
 
     <Fact>
     Public Sub CoreClientCallsTheAddressItIsGivenAndReportsNoErrorOnSuccess()
-        Dim client As New A.CoreClient(New Uri(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)))
+        Dim client As New A.CoreClient(ServiceUri())
         Dim version As String = Nothing
         Assert.True(client.GetVersion(version))
         Assert.False(client.HasError)
@@ -188,7 +192,7 @@ Public Class HostLinkTests
     <Fact>
     Public Sub ServerFaultBecomesCFFaultException()
         Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding(), _
-            New ServiceModel.EndpointAddress(String.Format("http://127.0.0.1:{0}/GalaxyTrack.svc", m_Port)))
+            New ServiceModel.EndpointAddress(ServiceUri()))
         Dim ex As CFFaultException = Assert.Throws(Of CFFaultException)(Function() client.StationLogOn())
         Assert.Contains("StationLogOn", ex.FaultMessage)
     End Sub
