@@ -136,13 +136,15 @@ Public Class HostLinkTests
         Assert.Equal(2, stored.Quantity)
     End Sub
 
+    ' The oldest spooled observation is one the server refuses; it does not hold up the next.
     <Fact>
     Public Sub ObservationsAreSpooledWhileTheServerIsDownAndSentWhenItIsBack()
         StartConnected()
         m_Server.Stop()
+        m_Core.LogTagObservation(New TagObservation(Date.Now.AddMinutes(-1), "", "Init", 0, 1, TagObservation.ObservationType.Initialize))
         Dim obs As TagObservation = NewObservation("H123457")
         m_Core.LogTagObservation(obs)
-        Assert.True(WaitFor(Function() m_Stored > 0 AndAlso m_Core.TagObservationCount > 0))
+        Assert.True(WaitFor(Function() m_Stored >= 2 AndAlso m_Core.TagObservationCount > 0))
         m_Server = StartServer()
         Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
         Assert.True(WaitFor(Function() m_Core.TagObservationCount = 0))
@@ -155,19 +157,6 @@ Public Class HostLinkTests
         Dim obs As TagObservation = NewObservation("H123461")
         m_Core.LogTagObservation(obs)
         Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
-    End Sub
-
-    <Fact>
-    Public Sub ObservationTheServerRefusesDoesNotHoldUpTheSpool()
-        StartConnected()
-        m_Server.Stop()
-        m_Core.LogTagObservation(New TagObservation(Date.Now.AddMinutes(-1), "", "Init", 0, 1, TagObservation.ObservationType.Initialize))
-        Dim obs As TagObservation = NewObservation("H123462")
-        m_Core.LogTagObservation(obs)
-        Assert.True(WaitFor(Function() m_Stored >= 2))
-        m_Server = StartServer()
-        Assert.True(WaitFor(Function() m_Server.TagObservations.Any(Function(o) o.EPCData = obs.EPCData)))
-        Assert.True(WaitFor(Function() m_Core.TagObservationCount = 0))
     End Sub
 
     <Fact>
