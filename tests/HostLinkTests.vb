@@ -172,7 +172,7 @@ Public Class HostLinkTests
 
     <Fact>
     Public Sub CoreClientCallsTheAddressItIsGivenAndReportsNoErrorOnSuccess()
-        Dim client As New A.CoreClient(ServiceUri())
+        Dim client As New CoreClient(ServiceUri())
         Dim version As String = Nothing
         Assert.True(client.GetVersion(version))
         Assert.False(client.HasError)

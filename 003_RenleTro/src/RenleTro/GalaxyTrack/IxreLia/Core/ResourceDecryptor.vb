@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Reflection
 
-Namespace A
+Namespace RenleTro.GalaxyTrack.IxreLia.Core
     Friend NotInheritable Class ResourceDecryptor
 
         Private Shared ReadOnly lockObject As Object

@@ -1,10 +1,8 @@
 Imports System.ServiceModel
 Imports System.ServiceModel.Channels
-Imports RenleTro.GalaxyTrack.IxreLia.Core.GalaxyTrackData
-Imports RenleTro.GalaxyTrack.IxreLia.Core
 Imports OpenNETCF.WindowsCE
 
-Namespace A
+Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
 ''' <summary>
 ''' Every field but _isConnected is Shared, so all instances share one error flag, endpoint and name.

@@ -1,4 +1,4 @@
-Namespace A
+Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
     '''<summary>
     '''  A strongly-typed resource class, for looking up localized strings, etc.
