@@ -6,9 +6,9 @@ Imports System.Threading
 Imports System.Xml.Serialization
 Imports System.ServiceModel
 
-Imports MelbeNo.RFID.EPCglobal ' For RFID Types
+Imports RenleTro.RFID.EPCglobal ' For RFID Types
 Imports RenleTro.GalaxyTrack.IxreLia
-Imports RenleTro.GalaxyTrack.IxreLia.GalaxyTrackData
+Imports RenleTro.GalaxyTrack.IxreLia.Core.GalaxyTrackData
 
 
 Namespace RenleTro.GalaxyTrack.IxreLia.Core
@@ -80,7 +80,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 			Get
 				' Every code but NoErr counts, including the codes set on this side when no reply
 				' came.
-				Return (ErrCode <> ErrorCode.NoErr) = True
+				Return ErrCode <> ErrorCode.NoErr
 			End Get
 		End Property
 
@@ -95,7 +95,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 			Get
 				' This relies on the declared order of the ErrorCode values: any code that sorts
 				' below Username counts here.
-				Return (ErrCode < ErrorCode.Username) = True
+				Return ErrCode < ErrorCode.Username
 			End Get
 		End Property
 
@@ -503,7 +503,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
 
         Public Overrides Function ToString() As String
-            ' As with IsError, only the Err code prints the message. Other codes print the station
+            ' Every code but NoErr prints the message, as IsError says. NoErr prints the station
             ' fields.
             If Me.IsError Then
                 Return "ErrMsg=" & Me.ErrMsg
@@ -638,7 +638,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                 UpTime.Days.ToString() & "D" & _
                 UpTime.Hours.ToString() & "H" & _
                 UpTime.Minutes.ToString() & "M" & _
-                CType(UpTime.Seconds, String) & "." & _
+                UpTime.Seconds.ToString() & "." & _
                 UpTime.Milliseconds.ToString("000") & "S"
         End Function
 		''' <summary>

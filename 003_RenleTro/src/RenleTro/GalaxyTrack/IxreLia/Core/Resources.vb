@@ -24,8 +24,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                 If Object.ReferenceEquals(resourceMan, Nothing) Then
                     ' The base name must match the embedded resource's manifest name, or lookups
                     ' throw MissingManifestResourceException.
-                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("MelbeNo.GalaxyTrack.IxreLia.Core.GalaxyTrackData", GetType(Resources).Assembly)
-                    resourceMan = temp
+                    resourceMan = New Global.System.Resources.ResourceManager("MelbeNo.GalaxyTrack.IxreLia.Core.GalaxyTrackData", GetType(Resources).Assembly)
                 End If
                 Return resourceMan
             End Get
