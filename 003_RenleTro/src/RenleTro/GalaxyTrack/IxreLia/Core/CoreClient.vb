@@ -62,12 +62,12 @@ Friend NotInheritable Class CoreClient
         Return response
     End Function
 
-    Public Function LookupEPCDataBySerialNumber(ByVal stationKey As String, ByVal serialNumber As String) As TagLookupReply
+    Public Function LookupEPCDataBySerialNumber(ByVal authToken As String, ByVal serialNumber As String) As TagLookupReply
         Dim response As New TagLookupReply(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
-            response = client.LookupEPCTagBySerialNumber_v2(stationKey, serialNumber)
+            response = client.LookupEPCTagBySerialNumber_v2(authToken, serialNumber)
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
             _isConnected = False
@@ -81,12 +81,12 @@ Friend NotInheritable Class CoreClient
         Return response
     End Function
 
-    Public Function SendInventoryObservation(ByVal stationKey As String, ByVal observation As InventoryObservation) As CoreResponse
+    Public Function SendInventoryObservation(ByVal authToken As String, ByVal observation As InventoryObservation) As CoreResponse
         Dim response As New CoreResponse(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
-            response = client.LogInventoryObservation_v2(stationKey, observation)
+            response = client.LogInventoryObservation_v2(authToken, observation)
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
             _isConnected = False
@@ -115,12 +115,12 @@ Friend NotInheritable Class CoreClient
         Return result
     End Function
 
-    Public Function UpdateStationStatus(ByVal stationKey As String, ByVal status As StationStatus) As CoreResponse
+    Public Function UpdateStationStatus(ByVal authToken As String, ByVal status As StationStatus) As CoreResponse
         Dim response As New CoreResponse(ErrorCode.StationNotReady, "")
         Dim client As GalaxyTrackDataClient = Nothing
         Try
             client = New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
-            response = client.SetStationStatus_v2(stationKey, status)
+            response = client.SetStationStatus_v2(authToken, status)
             SyncClock(response.CurrentTime, 1)
         Catch e As Exception
             _isConnected = False
@@ -132,7 +132,7 @@ Friend NotInheritable Class CoreClient
         Return response
     End Function
 
-    Public Function StoreTagObservation(ByVal stationKey As String, ByVal observation As TagObservation) As CoreResponse
+    Public Function StoreTagObservation(ByVal authToken As String, ByVal observation As TagObservation) As CoreResponse
         ' This stays Nothing when the call throws, so callers must check HasError before using the
         ' result.
         Dim response As CoreResponse = Nothing
@@ -140,7 +140,7 @@ Friend NotInheritable Class CoreClient
         Dim failed As Boolean = False
         Try
             ' Unlike the other reporting calls, this one does not sync the device clock.
-            response = client.LogTagObservation_v2(stationKey, observation)
+            response = client.LogTagObservation_v2(authToken, observation)
             failed = response.IsError
         Catch ex As Exception
             _isConnected = False
@@ -168,11 +168,11 @@ Friend NotInheritable Class CoreClient
         Return response
     End Function
 
-    Public Function DisconnectSpoolManager(ByVal stationKey As String) As Boolean
+    Public Function StationLogOff(ByVal authToken As String) As Boolean
         Dim client As New GalaxyTrackDataClient(GalaxyTrackDataClient.CreateDefaultBinding, _endpointAddress)
         Dim failed As Boolean = False
         Try
-            client.StationLogOff_v2(stationKey)
+            client.StationLogOff_v2(authToken)
             failed = False
         Catch ex As Exception
             _isConnected = False

@@ -30,7 +30,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         ''' Milliseconds to wait before the next sign-in attempt. ThreadMain raises it for some
         ''' sign-in error codes; other codes keep the current value.
         ''' </summary>
-        Private m_LookupReconnectPeriod As Integer = 1044
+        Private m_ReconnectPeriod As Integer = 1044
         Private m_CoreUri As Uri
         Private m_SerialNumber As String
         ''' <summary>
@@ -66,7 +66,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
             m_PathName = IO.Path.GetFullPath(IO.Path.Combine(CoreControl.GetCommonAppDataPath(), "observations"))
 
             If Not IO.Directory.Exists(m_PathName) Then
-                Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(m_PathName)
+                IO.Directory.CreateDirectory(m_PathName)
             End If
 
             m_SpoolManager = New TagObservationStore(m_PathName)
@@ -235,7 +235,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
 
         Protected Overrides Sub ThreadMain()
 
-            Dim NumFailedTries As Integer = 0
+            Dim NumTries As Integer = 0
 
             m_LastConnectTime = DateTime.Now
             ' Marks the last disconnect as five minutes back.
@@ -250,9 +250,8 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                , ShutdownEvent _
             }
 
-            Dim StoreCount As Integer = 0
             Dim DoExit As Boolean = False
-            Dim StoreMaxDuration As Integer = 100
+            Dim StoreMaxDuration As Integer = TagObservationStorePeriod
             Dim StopConnecting As Boolean = False
             Dim ConnectStopWatch As Stopwatch = Stopwatch.StartNew
             Dim TagObsStoreAfter As DateTime = Now
@@ -290,10 +289,10 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                 StopConnecting = False
                             End If
 
-                            If ConnectStopWatch.ElapsedMilliseconds > m_LookupReconnectPeriod Then
+                            If ConnectStopWatch.ElapsedMilliseconds > m_ReconnectPeriod Then
                                 ConnectStopWatch.Reset()
 
-                                Dim ConnectSuccess As Boolean = RefreshAuthorization()
+                                RefreshAuthorization()
 
                                 ' No reply at all: try again after the current period without
                                 ' raising AuthenticationChanged.
@@ -308,16 +307,16 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                         ' current period.
                                         Select Case m_AuthReply.ErrCode
                                             Case GalaxyTrackData.ErrorCode.SerialNumberInvalid
-                                                m_LookupReconnectPeriod = 60000
+                                                m_ReconnectPeriod = 60000
 
                                             Case GalaxyTrackData.ErrorCode.ImproperArgument
-                                                m_LookupReconnectPeriod = 300000
+                                                m_ReconnectPeriod = 300000
 
                                             Case GalaxyTrackData.ErrorCode.DatabaseOperationFailed
-                                                m_LookupReconnectPeriod = 15000
+                                                m_ReconnectPeriod = ReconnectPeriod
 
                                             Case GalaxyTrackData.ErrorCode.TimeoutError
-                                                m_LookupReconnectPeriod = 15000
+                                                m_ReconnectPeriod = ReconnectPeriod
                                         End Select
                                         ConnectStopWatch = Stopwatch.StartNew()
 
@@ -347,13 +346,13 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                 StoreObservationsToSpool(100)
 
                                 Dim ObsToStore As TagObservation = Nothing
-                                NumFailedTries = 0
+                                NumTries = 0
 
-                                ' NumFailedTries counts every attempt, successful or not, so a
+                                ' NumTries counts every attempt, successful or not, so a
                                 ' pass sends at most 101 observations.
-                                While Not m_SpoolManager.AllObsStored AndAlso NumFailedTries <= 100
+                                While Not m_SpoolManager.AllObsStored AndAlso NumTries <= 100
                                     If m_SpoolManager.Next(ObsToStore) Then
-                                        NumFailedTries += 1
+                                        NumTries += 1
                                         Dim reply As CoreResponse = Nothing
                                         If StoreTagObservation(ObsToStore, reply) Then
                                             ' An observation leaves the spool once the server
@@ -369,9 +368,9 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                                     End If
                                 End While
                             Else
-                                NumFailedTries = 0
-                                While Not m_Observations.IsEmpty AndAlso NumFailedTries <= 100
-                                    NumFailedTries += 1
+                                NumTries = 0
+                                While Not m_Observations.IsEmpty AndAlso NumTries <= 100
+                                    NumTries += 1
                                     Dim reply As CoreResponse = Nothing
                                     ' Peek before Dequeue keeps an observation that did not reach
                                     ' the server at the head of the queue.
@@ -399,10 +398,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
                             ' manual-reset events, so one that stays set ends every later wait at
                             ' once.
                             For WH As Integer = 0 To WaitHandleList.Count - 1 Step 1
-                                CheckExit = CheckExit OrElse
-                                            If(WaitHandleList(WH).WaitOne(0, False),
-                                               True,
-                                               False)
+                                CheckExit = CheckExit OrElse WaitHandleList(WH).WaitOne(0, False)
                             Next
 
                             ' When the deadline passes on a connected client, status is also sent,
@@ -501,10 +497,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         ''' </summary>
         Public Function IsAuthorized() As Boolean
             SyncLock m_AuthLock
-                Return If(Not m_AuthReply Is Nothing AndAlso _
-                           Not m_AuthReply.IsError, _
-                           True, _
-                           False)
+                Return Not m_AuthReply Is Nothing AndAlso Not m_AuthReply.IsError
             End SyncLock
 
         End Function
@@ -552,7 +545,7 @@ Namespace RenleTro.GalaxyTrack.IxreLia.Core
         Private Sub Disconnect()
             Try
                 If IsConnected Then
-                    Dim bDisconnected As Boolean = m_CoreClient.DisconnectSpoolManager(m_AuthReply.AuthToken)
+                    m_CoreClient.StationLogOff(m_AuthReply.AuthToken)
                 End If
             Catch ex As Exception
             Finally

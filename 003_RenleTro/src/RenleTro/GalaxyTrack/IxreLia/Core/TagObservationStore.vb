@@ -32,7 +32,7 @@ Friend NotInheritable Class TagObservationStore
     ''' </summary>
     Public Sub New(ByVal appBasePath As String)
         Me.m_store_is_configured = False
-        Me.m_tom = New TagObservationStoreSqlCeConnectionManager
+        Me.m_ConnectionManager = New TagObservationStoreSqlCeConnectionManager
         Me.m_store_has_observations = New ManualResetEvent(False)
         ' The backing field is set directly. The event was just created unsignaled, which matches
         ' a count of 0.
@@ -80,7 +80,7 @@ Friend NotInheritable Class TagObservationStore
     ''' <summary>
     ''' Returns a WaitHandle that is signaled while the store holds observations and reset when it holds none.
     ''' </summary>
-    Public ReadOnly Property StoreClosedEvent() As WaitHandle
+    Public ReadOnly Property HasObservationsEvent() As WaitHandle
         Get
             ' Signaled only while the cached count is above zero, so a consumer can wait here
             ' until a read is stored. It is reset when the store is empty and when Open failed.
@@ -94,22 +94,22 @@ Friend NotInheritable Class TagObservationStore
     Public Sub Open()
         ' A missing file is created together with its tables. An existing file is checked for
         ' missing tables once it is open.
-        If Not Me.m_tom.CheckDbFile(Me.m_DatabasePath) Then
-            Dim created As Boolean = Me.m_tom.CreateDBFile(Me.m_DatabasePath, Me.m_ConnectionString)
+        If Not Me.m_ConnectionManager.CheckDbFile(Me.m_DatabasePath) Then
+            Me.m_ConnectionManager.CreateDBFile(Me.m_DatabasePath, Me.m_ConnectionString)
         End If
 
-        Me.m_tom.OpenDatabase(Me.m_ConnectionString)
+        Me.m_ConnectionManager.OpenDatabase(Me.m_ConnectionString)
 
-        If Me.m_tom.IsOpen Then
+        If Me.m_ConnectionManager.IsOpen Then
             ' The table check runs once per Open/Close cycle. Close clears the flag, and a failed
             ' check is retried on the next Open.
             If Not Me.m_store_is_configured Then
-                Me.m_store_is_configured = Me.m_tom.EnsureCollectTableExistAndPrepared()
+                Me.m_store_is_configured = Me.m_ConnectionManager.EnsureCollectTableExistAndPrepared()
             End If
 
             ' Rows can survive from an earlier run, so the count is reloaded from the table.
             ' Setting it also signals or resets the wait handle.
-            Me.m_obs_count = Me.m_tom.GetSize
+            Me.m_obs_count = Me.m_ConnectionManager.GetSize
         Else
             Me.m_obs_count = -1
         End If
@@ -119,7 +119,7 @@ Friend NotInheritable Class TagObservationStore
     ''' Closes a store, making it not ready for reading or adding Tag observations
     ''' </summary>
     Public Sub Close()
-        Me.m_tom.CloseDatabase()
+        Me.m_ConnectionManager.CloseDatabase()
         Me.m_store_is_configured = False
 
     End Sub
@@ -131,13 +131,13 @@ Friend NotInheritable Class TagObservationStore
     ''' <param name="tobs">TagObservation</param>
     ''' <remarks>store and count are updated</remarks>
     Public Sub Add(ByVal tobs As TagObservation)
-        If Me.m_tom.AddTagObservation(tobs) Then
+        If Me.m_ConnectionManager.AddTagObservation(tobs) Then
             ' Counted in memory to avoid a COUNT query on each add. On failure the count is
             ' reloaded from the table so it cannot drift.
             Me.m_obs_count += 1
         Else
             AppLogger.LogMsg(LogLevel.Error, "Failed to add tag observation {0}.", tobs)
-            Me.m_obs_count = Me.m_tom.GetSize
+            Me.m_obs_count = Me.m_ConnectionManager.GetSize
         End If
     End Sub
 
@@ -148,7 +148,7 @@ Friend NotInheritable Class TagObservationStore
     ''' <returns>True if a value is set, false otherwise</returns>
     Public Function [Next](ByRef tagObs As TagObservation) As Boolean
         ' Reads without removing and leaves the count unchanged.
-        Return Me.m_tom.TagObservationNext(tagObs)
+        Return Me.m_ConnectionManager.TagObservationNext(tagObs)
     End Function
 
     ''' <summary>
@@ -156,13 +156,13 @@ Friend NotInheritable Class TagObservationStore
     ''' </summary>
     ''' <param name="tagObsId">Id of tagobservation to be removed</param>
     Public Sub Remove(ByVal tagObsId As Long)
-        If Me.m_tom.TagObservationRemove(tagObsId) Then
+        If Me.m_ConnectionManager.TagObservationRemove(tagObsId) Then
             ' The count drops only when exactly one row was deleted. An unknown id deletes nothing
             ' and forces a recount.
             Me.m_obs_count -= 1
         Else
             AppLogger.LogMsg(LogLevel.Error, "Failed to remove tag observation {0}.", tagObsId)
-            Me.m_obs_count = Me.m_tom.GetSize
+            Me.m_obs_count = Me.m_ConnectionManager.GetSize
         End If
     End Sub
 
@@ -315,7 +315,7 @@ Friend NotInheritable Class TagObservationStore
                 Dim ceng As SqlCeEngine
                 Dim dbDir As String = Path.GetDirectoryName(dbFileName)
                 If Not Directory.Exists(dbDir) Then
-                    Dim dir_i As DirectoryInfo = Directory.CreateDirectory(dbDir)
+                    Directory.CreateDirectory(dbDir)
                 End If
 
                 ' CreateDatabase fails if the file already exists, so it is only reached after
@@ -329,7 +329,7 @@ Friend NotInheritable Class TagObservationStore
 
                 sqlceconnection.Open()
 
-                Dim schema_created As Boolean = Me.CreateSchema(sqlceconnection)
+                Me.CreateSchema(sqlceconnection)
 
                 sqlceconnection.Close()
 
@@ -354,7 +354,7 @@ Friend NotInheritable Class TagObservationStore
                     Try
                         Dim command As SqlCeCommand = connection.CreateCommand
                         command.CommandText = schema_cmd
-                        Dim RowsAffected As Integer = command.ExecuteNonQuery()
+                        command.ExecuteNonQuery()
 
                     Catch ex As Exception
                         AppLogger.LogMsg(LogLevel.Error, "Fail to complete database creation {0}", ex)
@@ -425,7 +425,7 @@ Friend NotInheritable Class TagObservationStore
                             Dim epc_data As String = SqlCeConnectionManager.GetStringValue(reader("TagId"), Nothing)
                             ' TagId is stored as EPC text, taken from EPCData on insert, and
                             ' parsed back into TagId here.
-                            Dim tag_id_encoded As Boolean = EPCEncodingFactory.TryParse(epc_data, tagObs.TagId)
+                            EPCEncodingFactory.TryParse(epc_data, tagObs.TagId)
 
                             tagObs.StationName = SqlCeConnectionManager.GetStringValue(reader("StationName"), "")
                             tagObs.ReaderId = SqlCeConnectionManager.GetIntegerValue(reader("ReaderId"), -1)
@@ -476,7 +476,7 @@ Friend NotInheritable Class TagObservationStore
     ''' <summary>
     ''' Manages Access to the database used for storing Tag observations
     ''' </summary>
-    Private m_tom As TagObservationStoreSqlCeConnectionManager
+    Private m_ConnectionManager As TagObservationStoreSqlCeConnectionManager
 
 
 #End Region
