@@ -1,4 +1,3 @@
-Imports System.Text
 Imports System.Text.RegularExpressions
 
 Imports RenleTro.RFID.EPCglobal.TDS
@@ -42,7 +41,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
 
     Public Const EncodingScheme As String = "BRIREZO-96"
     Public Const UriTagType As String = "BRIREZO-96"
-    Public Const UriRegexPatternPrefix As String = "urn:mellelio:tag:" + EncodingScheme + ":"
+    Public Const UriRegexPatternPrefix As String = UriMelleLioTagTypePrefix + EncodingScheme + ":"
     ''' <summary>
     ''' URI text admits only the filter digits 0 to 3.
     ''' </summary>
@@ -345,7 +344,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
     Public Shared Shadows Function TryConvertTagHexToEPCEncoding(ByVal TagHex As String) As EPCEncoding
         Try
             Dim tryResult As EPCEncoding = Nothing
-            Dim parseSuccess As Boolean = EPCEncodingFactory.TryParseHex(TagHex, tryResult)
+            EPCEncodingFactory.TryParseHex(TagHex, tryResult)
             Return tryResult
         Catch ex As Exception
             Return Nothing
@@ -358,7 +357,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
             ' upper-case hex digits, for example "3000." followed by 24 hex digits.
             Dim tagHex As String = Gen2PC.ToString("X4") + "." + ArrayEx.AsString(Of UInt16)(EPCData, "X4", "")
             Dim tryResult As EPCEncoding = Nothing
-            Dim parseSuccess As Boolean = EPCEncodingFactory.TryParseHex(tagHex, tryResult)
+            EPCEncodingFactory.TryParseHex(tagHex, tryResult)
             Return tryResult
         Catch ex As Exception
             Return Nothing
@@ -368,7 +367,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
     Public Shared Shadows Function TryConvertRawURIToEPCEncoding(ByVal RawURI As String) As EPCEncoding
         Try
             Dim rawresult As EPCEncoding = Nothing
-            Dim parseSuccess As Boolean = EPCEncodingFactory.TryParseRawUri(RawURI, rawresult)
+            EPCEncodingFactory.TryParseRawUri(RawURI, rawresult)
             Return rawresult
         Catch ex As Exception
             Return Nothing
@@ -385,12 +384,12 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
             Uri = UriScheme + UriNid + TagEncodingDelim + Uri
         End If
 
-        Dim m As Text.RegularExpressions.Group = Regex.Match(Uri, UriRegexPatternTag)
+        Dim m As Match = Regex.Match(Uri, UriRegexPatternTag)
         If m.Success Then
             ' assume Uri is correct encoding for BRIREZO96
-            Dim NVPairs() As String = Uri.Split(TagEncodingDelim)
+            Dim UriParts() As String = Uri.Split(TagEncodingDelim)
             ' Index 4 is the tag body, after the four pieces of UriRegexPatternPrefix.
-            Dim EncodingFields() As String = NVPairs(4).Split(EncodingDelim)
+            Dim EncodingFields() As String = UriParts(4).Split(EncodingDelim)
             ' .split() returns the substrings in the order in the string
             Dim ftr As BRIREZO96.FilterValues = CType(EncodingFields(0), BRIREZO96.FilterValues)
             Dim md As String = EncodingFields(1)
@@ -436,11 +435,10 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
     End Function
 
     Public Shared Function FilterValueToGen2PC(ByVal FilterValue As BRIREZO96.FilterValues) As UInt16
-        Dim NSI As Integer = Functions.WordsForNumBits(NumBits)
+        Dim NumWords As Integer = Functions.WordsForNumBits(NumBits)
         ' The PC is rebuilt from the word count for NumBits, the toggle bit and the AFI for
         ' this filter.
-        Dim Gen2PC As UInt16 = Functions.EncodeProtocolControl(NSI, True, FilterValueToAFI(FilterValue))
-        Return Gen2PC
+        Return Functions.EncodeProtocolControl(NumWords, True, FilterValueToAFI(FilterValue))
     End Function
 
     ' no validation test necessary, cast separately
@@ -505,27 +503,27 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         End If
 
         Dim year As Integer = MfrDate.Year
-        Dim julianDay As Integer = MfrDate.DayOfYear
+        Dim dayOfYear As Integer = MfrDate.DayOfYear
 
         ' VB applies subtraction before the shift, so this is (year - MinMfrYear) shifted left
         ' by MfrDate_YearShift, then Or'ed with the day of year in the low bits; for 1
         ' February the day part is 32.
-        Return year - MinMfrYear << MfrDate_YearShift Or julianDay
+        Return year - MinMfrYear << MfrDate_YearShift Or dayOfYear
     End Function
 
     Protected Shared Function IsMfrDateValid(ByVal EncodedMfrDate As UInt16) As Boolean
         Dim Ok As Boolean = True
 
-        Dim dy As Integer
-        Dim ddd As Integer
+        Dim year As Integer
+        Dim dayOfYear As Integer
 
-        Dim year As UInt16 = CUShort((EncodedMfrDate And MfrDate_YearMask) >> MfrDate_YearShift)
-        dy = MinMfrYear + year
+        Dim yearOffset As UInt16 = (EncodedMfrDate And MfrDate_YearMask) >> MfrDate_YearShift
+        year = MinMfrYear + yearOffset
 
-        ddd = CInt(EncodedMfrDate And MfrDate_DayMask)   ' julian day value
+        dayOfYear = CInt(EncodedMfrDate And MfrDate_DayMask)
         ' Day 0 fails; a year has 366 days only when it is a leap year, so day 366 passes for
         ' 2016 and fails for 2015.
-        If ddd < 1 OrElse ddd > CInt(IIf(DateTime.IsLeapYear(dy), 366, 365)) Then
+        If dayOfYear < 1 OrElse dayOfYear > CInt(IIf(DateTime.IsLeapYear(year), 366, 365)) Then
             Ok = False
         End If
 
@@ -534,19 +532,19 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
 
     ''' <remarks>Need a separate method so compiler can create delegate for it</remarks>
     Protected Shared Function DecodeMfrDate(ByVal EncodedMfrDate As UInt16) As DateTime
-        Dim year As UInt16 = CUShort((EncodedMfrDate And MfrDate_YearMask) >> MfrDate_YearShift)
-        Dim dy As Integer = MinMfrYear + year
+        Dim yearOffset As UInt16 = (EncodedMfrDate And MfrDate_YearMask) >> MfrDate_YearShift
+        Dim year As Integer = MinMfrYear + yearOffset
 
-        Dim ddd As Integer = CInt(EncodedMfrDate And MfrDate_DayMask)   ' julian day value
-        If ddd < 1 OrElse ddd > CInt(IIf(DateTime.IsLeapYear(dy), 366, 365)) Then
+        Dim dayOfYear As Integer = CInt(EncodedMfrDate And MfrDate_DayMask)
+        If dayOfYear < 1 OrElse dayOfYear > CInt(IIf(DateTime.IsLeapYear(year), 366, 365)) Then
             Throw New EPCFieldInvalidException(BRIREZO96.EncodingScheme, BRIREZO96.MfrDateComponentName, EncodedMfrDate, "Invalid julian date")
         End If
 
-        Dim d0 As New DateTime(dy, 1, 1)    ' add julian day to Janurary 1
-        With d0
+        Dim firstOfYear As New DateTime(year, 1, 1)    ' add the day of year to January 1
+        With firstOfYear
             ' Day of year 1 is 1 January, hence the minus one; day 60 gives 1 March in 2015
             ' but 29 February in 2016.
-            Return .AddDays(ddd - 1)
+            Return .AddDays(dayOfYear - 1)
         End With
     End Function
 #End Region  ' Mfr Date components
@@ -582,14 +580,14 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
             ich = 0
         End If
         Dim num As UInt64
-        Dim parseSuccess As Boolean = CByte(0)
+        Dim parseSuccess As Boolean = False
         Try
             num = UInt64.Parse(SerialNumber.Substring(index)) ' can't use CULng--unsafe at runtime
-            parseSuccess = CByte(1)
+            parseSuccess = True
         Catch ex As Exception
-            parseSuccess = 0
+            parseSuccess = False
         End Try
-        If parseSuccess = 0 Then
+        If Not parseSuccess Then
             Throw New EPCFieldInvalidException(BRIREZO96.EncodingScheme, BRIREZO96.SerialNumberComponentName, SerialNumber, "invalid serial numeric")
         End If
         ' A letter-prefixed serial allows 1 to 999999, padded to six digits; a numeric-only
@@ -606,8 +604,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         End If
         ' The alpha code goes above the numeric bits and the number below; "A000042" gives (65
         ' << SerialNumericOnlyValueNumBits) Or 42.
-        Dim lOut As UInt64 = CULng(ich) << CInt(SerialNumericOnlyValueNumBits) Or num
-        Return lOut
+        Return CULng(ich) << SerialNumericOnlyValueNumBits Or num
     End Function
 
 
@@ -617,7 +614,6 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         ' range test
         ' serial numeric value can be 1-2 or 1-7 digits
         Dim ich As Byte = CType((EncodedSerialNumber >> BRIREZO96.SerialNumericValueNumBits) And &HFF, Byte) ' works since ULng up to 2^Num-1 Byte.MaxValue
-        Dim ch As Char = ChrW(ich)
         Dim lSerialNumeric As UInt64 = (EncodedSerialNumber And SerialNumericMask)
         ' As in DecodeSerialNumber, any nonzero alpha byte must be A..Z.
         If ich <> 0 Then
@@ -640,7 +636,7 @@ Public Class BRIREZO96 : Inherits MelleLioTag : Implements IComparable(Of BRIREZ
         Dim isAlpha As Boolean = (ICh <> 0)
         Dim SerialNumeric As UInt64 = (EncodedSerialNumber And SerialNumericMask)
         If isAlpha Then
-            If ICh < Asc("A"c) Or Asc("Z"c) < ICh Then
+            If ICh < MinSerialAlphaCodeValue Or MaxSerialAlphaCodeValue < ICh Then
                 Throw New EPCFieldInvalidException(BRIREZO96.EncodingScheme, BRIREZO96.SerialNumberComponentName, EncodedSerialNumber, "Invalid alphacode value")
             End If
             Dim chAlpha As Char = ChrW(ICh)

@@ -1,4 +1,4 @@
-' Field names, bit layout and URI pieces of BRIREZO96 (BRIREZO96.2.vb), from its comments, regexes and limits.
+' Field names, bit layout and URI pieces of BRIREZO96.
 ' EPC bits (bit 0 = MSB of the first EPC word): 0-39 encoding head (zero), 40-47 reserved (zero),
 ' 48-63 mfr date (7-bit year offset from MinMfrYear, 9-bit day of year), 64-95 serial (8-bit alpha
 ' code, 0 for a numeric-only serial, then 24-bit number); the unique id is date and serial, 48-95.

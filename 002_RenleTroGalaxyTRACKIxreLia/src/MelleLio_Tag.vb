@@ -40,7 +40,7 @@ Public Class BRIREZO96Factory
 
   Public Overrides Function Create(ByVal Gen2PC As UShort, ByVal EPCData() As UShort) As NonEPCTag
     ' This overload always assumes a 96-bit tag.
-    Return Create(96, Gen2PC, EPCData)
+    Return Create(BRIREZO96.NumBits, Gen2PC, EPCData)
   End Function
 
   Public Overrides Function Create(ByVal NumBits As Integer, ByVal Gen2PC As UShort, ByVal EPCData() As UShort) As NonEPCTag
@@ -127,9 +127,8 @@ Namespace MelleLio
           ' Nothing when the subclass supplies no tag type.
           Return Nothing
         End If
-        ' This literal must stay equal to UriMelleLioTagTypePrefix, or built URIs will not match
-        ' the encoding pattern. For example, type "abc-96" gives "urn:mellelio:tag:abc-96:".
-        Return ("urn:mellelio:tag:" & tagType & ":")
+        ' For example, type "abc-96" gives "urn:mellelio:tag:abc-96:".
+        Return (UriMelleLioTagTypePrefix & tagType & ":")
       End Get
     End Property
 
