@@ -53,7 +53,7 @@ Imports System.ServiceModel
     '' </summary>
     Public ReadOnly Property IsError() As Boolean
         Get
-            Return Convert.ToBoolean(ErrCode <> GalaxyTrackData.ErrorCode.Success)
+            Return ErrCode <> GalaxyTrackData.ErrorCode.Success
         End Get
     End Property
 
@@ -64,7 +64,7 @@ Imports System.ServiceModel
         Get
             ' This relies on the enum order. Only codes numerically below Success count as
             ' transmission errors. Codes above it still make IsError true.
-            Return Convert.ToBoolean(ErrCode < GalaxyTrackData.ErrorCode.Success)
+            Return ErrCode < GalaxyTrackData.ErrorCode.Success
         End Get
     End Property
 

@@ -34,7 +34,7 @@ Imports RenleTro.Threading
     Private mStartTime As Date
     Private mUpTimeBase As Date
     Private mevtConnectionChanged As ManualResetEvent
-    Private mbHostCapabilityNegotiationComplete As Boolean
+    Private mbStationIsEnabled As Boolean
     Private mbStationIsRunning As Boolean
     Private mbReaderIsOnline As Boolean
     Private mStagedTagObservations As HostControlTagObservationMgr
@@ -47,7 +47,7 @@ Imports RenleTro.Threading
 
     Public Sub New(ByVal HostUri As Uri, ByVal HostDbConnectionString As String)
         mevtConnectionChanged = New ManualResetEvent(False)
-        mbHostCapabilityNegotiationComplete = False
+        mbStationIsEnabled = False
         mbStationIsRunning = False
         mbReaderIsOnline = False
         ' Capacity is 1000 reads. When it is full, LogTagObservation drops the read instead of
@@ -118,7 +118,7 @@ Imports RenleTro.Threading
         ' The report therefore sees all three flags from one call, and a change made during a send
         ' is not lost.
         SyncLock mevtConnectionChanged
-            mbHostCapabilityNegotiationComplete = IsEnabled
+            mbStationIsEnabled = IsEnabled
             mbStationIsRunning = IsRunning
             mbReaderIsOnline = ReaderOnLine
             Dim fSignal As Boolean = mevtConnectionChanged.Set()
@@ -207,7 +207,7 @@ Imports RenleTro.Threading
                     ' after the send, under the lock.
                     If mevtConnectionChanged.WaitOne(mcnConnectionChangedThreadTimeout, False) Then
                         SyncLock mevtConnectionChanged
-                            mProviderLink.SendStationHealthReport(UpTime, mbHostCapabilityNegotiationComplete, mbStationIsRunning, mbReaderIsOnline)
+                            mProviderLink.SendStationHealthReport(UpTime, mbStationIsEnabled, mbStationIsRunning, mbReaderIsOnline)
                             Dim fOk As Boolean = mevtConnectionChanged.Reset()
                         End SyncLock
                     End If
@@ -289,7 +289,7 @@ Imports RenleTro.Threading
                             fThreadNotified = True
                             If mProviderLink.IsRunning Then
                                 SyncLock mevtConnectionChanged
-                                    If Not mProviderLink.SendStationHealthReport(UpTime, mbHostCapabilityNegotiationComplete, mbStationIsRunning, mbReaderIsOnline) Then
+                                    If Not mProviderLink.SendStationHealthReport(UpTime, mbStationIsEnabled, mbStationIsRunning, mbReaderIsOnline) Then
                                         fHostConnected = False
                                     End If
                                 End SyncLock

@@ -209,7 +209,7 @@ Public Class GalaxyTrackDataClient
     ''' </summary>
     Public Sub New(ByVal binding As System.ServiceModel.Channels.Binding, ByVal remoteAddress As System.ServiceModel.EndpointAddress)
         MyBase.New(binding, remoteAddress)
-        SecureSetting(binding)
+        AddProtectionRequirements(binding)
     End Sub
     
     ''' <summary>
@@ -219,13 +219,13 @@ Public Class GalaxyTrackDataClient
     ''' </summary>
     Private Function GetVersionLocal(ByVal GetVersionRequest As GetVersionRequest) As GetVersionResponse
         
-        Dim Result As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
-        Result.Action = "urn:RenleTro/GalaxyTrack/IxreLia:GetVersion"
-        Result.RequestIsWrapped = true
-        Result.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:GetVersionResponse"
-        Result.ResponseIsWrapped = true
+        Dim info As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
+        info.Action = "urn:RenleTro/GalaxyTrack/IxreLia:GetVersion"
+        info.RequestIsWrapped = true
+        info.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:GetVersionResponse"
+        info.ResponseIsWrapped = true
         
-        Dim Reply As GetVersionResponse = Invoke(Of GetVersionRequest, GetVersionResponse)(Result, GetVersionRequest)
+        Dim Reply As GetVersionResponse = Invoke(Of GetVersionRequest, GetVersionResponse)(info, GetVersionRequest)
         Return Reply
     End Function
     
@@ -237,13 +237,13 @@ Public Class GalaxyTrackDataClient
     
     Private Function SetStationStatusLocal(ByVal SetStationStatusRequest As SetStationStatusRequest) As SetStationStatusResponse
         
-        Dim Result As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
-        Result.Action = "urn:RenleTro/GalaxyTrack/IxreLia:SetStationStatus"
-        Result.RequestIsWrapped = true
-        Result.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:SetStationStatusResponse"
-        Result.ResponseIsWrapped = true
+        Dim info As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
+        info.Action = "urn:RenleTro/GalaxyTrack/IxreLia:SetStationStatus"
+        info.RequestIsWrapped = true
+        info.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:SetStationStatusResponse"
+        info.ResponseIsWrapped = true
         
-        Dim Reply As SetStationStatusResponse = Invoke(Of SetStationStatusRequest, SetStationStatusResponse)(Result, SetStationStatusRequest)
+        Dim Reply As SetStationStatusResponse = Invoke(Of SetStationStatusRequest, SetStationStatusResponse)(info, SetStationStatusRequest)
         Return Reply
     End Function
     
@@ -260,13 +260,13 @@ Public Class GalaxyTrackDataClient
     
     Private Function LogTagObservationLocal(ByVal LogTagObservationRequest As LogTagObservationRequest) As LogTagObservationResponse
         
-        Dim Result As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
-        Result.Action = "urn:RenleTro/GalaxyTrack/IxreLia:LogTagObservation"
-        Result.RequestIsWrapped = true
-        Result.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:LogTagObservationResponse"
-        Result.ResponseIsWrapped = true
+        Dim info As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
+        info.Action = "urn:RenleTro/GalaxyTrack/IxreLia:LogTagObservation"
+        info.RequestIsWrapped = true
+        info.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:LogTagObservationResponse"
+        info.ResponseIsWrapped = true
         
-        Dim Reply As LogTagObservationResponse = Invoke(Of LogTagObservationRequest, LogTagObservationResponse)(Result, LogTagObservationRequest)
+        Dim Reply As LogTagObservationResponse = Invoke(Of LogTagObservationRequest, LogTagObservationResponse)(info, LogTagObservationRequest)
         Return Reply
     End Function
     
@@ -278,13 +278,13 @@ Public Class GalaxyTrackDataClient
     
     Private Function LogInventoryObservationLocal(ByVal LogInventoryObservationRequest As LogInventoryObservationRequest) As LogInventoryObservationResponse
         
-        Dim Result As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
-        Result.Action = "urn:RenleTro/GalaxyTrack/IxreLia:LogInventoryObservation"
-        Result.RequestIsWrapped = true
-        Result.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:LogInventoryObservationResponse"
-        Result.ResponseIsWrapped = true
+        Dim info As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
+        info.Action = "urn:RenleTro/GalaxyTrack/IxreLia:LogInventoryObservation"
+        info.RequestIsWrapped = true
+        info.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:LogInventoryObservationResponse"
+        info.ResponseIsWrapped = true
         
-        Dim Reply As LogInventoryObservationResponse = Invoke(Of LogInventoryObservationRequest, LogInventoryObservationResponse)(Result, LogInventoryObservationRequest)
+        Dim Reply As LogInventoryObservationResponse = Invoke(Of LogInventoryObservationRequest, LogInventoryObservationResponse)(info, LogInventoryObservationRequest)
         Return Reply
     End Function
     
@@ -296,13 +296,13 @@ Public Class GalaxyTrackDataClient
     
     Private Function StationLogOnLocal(ByVal StationLogOnRequest As StationLogOnRequest) As StationLogOnResponse
         
-        Dim Result As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
-        Result.Action = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOn"
-        Result.RequestIsWrapped = true
-        Result.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOnResponse"
-        Result.ResponseIsWrapped = true
+        Dim info As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
+        info.Action = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOn"
+        info.RequestIsWrapped = true
+        info.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOnResponse"
+        info.ResponseIsWrapped = true
         
-        Dim Reply As StationLogOnResponse = Invoke(Of StationLogOnRequest, StationLogOnResponse)(Result, StationLogOnRequest)
+        Dim Reply As StationLogOnResponse = Invoke(Of StationLogOnRequest, StationLogOnResponse)(info, StationLogOnRequest)
         Return Reply
     End Function
     
@@ -317,13 +317,13 @@ Public Class GalaxyTrackDataClient
     
     Private Function StationLogOffLocal(ByVal StationLogOffRequest As StationLogOffRequest) As StationLogOffResponse
         
-        Dim Result As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
-        Result.Action = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOff"
-        Result.RequestIsWrapped = true
-        Result.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOffResponse"
-        Result.ResponseIsWrapped = true
+        Dim info As CFClientBase(Of IGalaxyTrackData).CFInvokeInfo = New CFClientBase(Of IGalaxyTrackData).CFInvokeInfo()
+        info.Action = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOff"
+        info.RequestIsWrapped = true
+        info.ReplyAction = "urn:RenleTro/GalaxyTrack/IxreLia:StationLogOffResponse"
+        info.ResponseIsWrapped = true
         
-        Dim Reply As StationLogOffResponse = Invoke(Of StationLogOffRequest, StationLogOffResponse)(Result, StationLogOffRequest)
+        Dim Reply As StationLogOffResponse = Invoke(Of StationLogOffRequest, StationLogOffResponse)(info, StationLogOffRequest)
         Return Reply
     End Function
     
@@ -336,7 +336,7 @@ Public Class GalaxyTrackDataClient
     ''' <summary>
     ''' This binding uses SOAP 1.1 text encoding in UTF-8 over plain HTTP, with no security
     ''' element. SOAP 1.1 carries AddressingVersion.None, which selects the first branch in
-    ''' SecureSetting if that method gets past its check.
+    ''' AddProtectionRequirements if that method gets past its check.
     ''' </summary>
     Public Shared Function CreateDefaultBinding() As System.ServiceModel.Channels.Binding
         Dim Result As System.ServiceModel.Channels.CustomBinding = New System.ServiceModel.Channels.CustomBinding()
@@ -352,7 +352,7 @@ Public Class GalaxyTrackDataClient
     ''' are keyed by request action and outgoing parts by reply action. Each listed action gets
     ''' both signature and encryption.
     ''' </summary>
-    Private Sub SecureSetting(ByVal remoteBinding As System.ServiceModel.Channels.Binding)
+    Private Sub AddProtectionRequirements(ByVal remoteBinding As System.ServiceModel.Channels.Binding)
         ' Non-secure bindings return here, before anything is added to Parameters.
         If Not (CFClientBase(Of IGalaxyTrackData).IsSecureMessageBinding(remoteBinding)) Then
             Return
@@ -416,7 +416,7 @@ Public Class GalaxyTrackDataClient
             CFClientBase(Of IGalaxyTrackData).ApplyProtection("urn:RenleTro/GalaxyTrack/IxreLia:StationLogOffResponse", Info.OutgoingEncryptionParts,  _
                     true)
         End If
-        ' SecureSetting runs only from the constructor, so each client holds at most one
+        ' AddProtectionRequirements runs only from the constructor, so each client holds at most one
         ' requirement set.
         Me.Parameters.Add(Info)
     End Sub

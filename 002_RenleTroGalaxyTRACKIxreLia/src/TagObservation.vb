@@ -17,16 +17,16 @@ Public Class TagObservation
     Select Case ObsType
       Case ObservationType.Initialize
         ' This mapping must stay the inverse of SetObsType.
-        Return CChar("I"c)
+        Return "I"c
       Case ObservationType.FailedTag
-        Return CChar("F"c)
+        Return "F"c
       Case ObservationType.Visibility
-        Return CChar("V"c)
+        Return "V"c
       Case ObservationType.Kill
-        Return CChar("K"c)
+        Return "K"c
       Case Else
         ' "?" maps back to Unknown in SetObsType.
-        Return CChar("?"c)
+        Return "?"c
     End Select
   End Function
 
