@@ -60,7 +60,7 @@ Public Class ReaderTests
         m_Ctrl.Start()
         m_Ctrl.ClearAntennaConfiguration()
         m_Ctrl.SetAntennaConfiguration(1, 27.0, 33)
-        m_Ctrl.StartWriteTag(CUShort(1), CUInt(2000), tag)
+        m_Ctrl.StartWriteTag(1, 2000, tag)
     End Sub
 
     <Fact>

@@ -158,7 +158,7 @@ Namespace GalaxyTrack_Mobile
 
             Public ReadOnly Property IsValid() As Boolean
                 Get
-                    Return If(Me.AccessSpec Is Nothing, True, False)
+                    Return Me.AccessSpec Is Nothing
                 End Get
             End Property
 
@@ -390,8 +390,7 @@ Namespace GalaxyTrack_Mobile
                 ' or above 655.35 dBm do not fit a UShort.
                 Dim LookupTxPower As UShort = Math.Round(LookupTxPower_dBm * 100.0, 0)
                 Dim TxPower As UShort = Me.FindClosestTxPower(LookupTxPower)
-                Dim RetVal = TxPower / 100.0
-                Return RetVal
+                Return TxPower / 100.0
             End Function
 
 
@@ -653,7 +652,7 @@ Namespace GalaxyTrack_Mobile
             ''' The counter starts at 1 and is incremented before it is returned, so the first id
             ''' handed out is 2.
             ''' </summary>
-            Public Function NexAvailableAccessSpecId() As UInt32
+            Public Function NextAvailableAccessSpecId() As UInt32
                 If mNextAccessSpecId = 0 Then mNextAccessSpecId = 1
                 mNextAccessSpecId += 1
                 Return mNextAccessSpecId
@@ -670,7 +669,7 @@ Namespace GalaxyTrack_Mobile
         ''' reader is probed every 10 s.
         ''' </summary>
         Protected mWakeupInterval As Integer = MIN_WAKEUP_INTERVAL_MS
-        Protected mWasConnected As Boolean = CBool(0)
+        Protected mWasConnected As Boolean = False
 
         Protected Const MAX_ANTENNAS = 4
         Protected mLLRPComm As LLRPComm
@@ -703,14 +702,14 @@ Namespace GalaxyTrack_Mobile
         ''' These are AutoResetEvents. Each Set releases a single wait, and a Set with no waiter
         ''' stays signalled, so a later wait returns at once.
         ''' </summary>
-        Protected mReadTagStopped As New AutoResetEvent(CBool(0))
-        Protected mWriteTagStopped As New AutoResetEvent(CBool(0))
+        Protected mReadTagStopped As New AutoResetEvent(False)
+        Protected mWriteTagStopped As New AutoResetEvent(False)
         Protected Const ThreadSleep As Integer = 250
 
         Public Sub New(ByVal IPAddress As String)
             Me.mIPAddress = IPAddress
-            mCommandQueue = New BlockingQueue(Of CtrlEvent)(CBool(0))
-            mTagEventQueue = New BlockingQueue(Of List(Of TagReportData))(CBool(0))
+            mCommandQueue = New BlockingQueue(Of CtrlEvent)(False)
+            mTagEventQueue = New BlockingQueue(Of List(Of TagReportData))(False)
         End Sub
 
         Public Property IPAddress() As String
@@ -724,7 +723,7 @@ Namespace GalaxyTrack_Mobile
 
         Public ReadOnly Property IsConnected() As Boolean
             Get
-                Return If(mLLRPComm Is Nothing OrElse Not mLLRPComm.IsConnected(), False, CBool(1))
+                Return mLLRPComm IsNot Nothing AndAlso mLLRPComm.IsConnected()
             End Get
         End Property
 
@@ -749,7 +748,7 @@ Namespace GalaxyTrack_Mobile
             End Get
         End Property
 
-        Public ReadOnly Property ModeName() As String
+        Public ReadOnly Property ModelName() As String
             Get
                 Select Case mModelNameCode
                     Case 231
@@ -805,7 +804,7 @@ Namespace GalaxyTrack_Mobile
         Public Function IsValidAntennaId(ByVal AntennaId As Integer) As Boolean
             ' Antenna ids are 1-based. Until InitDevice sets mNumAntennas, it is 0 and every id is
             ' invalid.
-            Return If(1 > AntennaId OrElse AntennaId > mNumAntennas, False, True)
+            Return 1 <= AntennaId AndAlso AntennaId <= mNumAntennas
         End Function
         Public Sub SetAntennaConfiguration( _
             ByVal AntennaId As Integer, _
@@ -852,7 +851,7 @@ Namespace GalaxyTrack_Mobile
 
         Public Sub ReadTag()
             ' 60000 ms fits a UInt16 (maximum 65535); longer timeouts cannot be passed.
-            ReadTag(CType(60000, UInt16))
+            ReadTag(60000)
         End Sub
 
         Public Sub ReadTag ( _
@@ -863,10 +862,10 @@ Namespace GalaxyTrack_Mobile
         End Sub
 
         Public Function StopReadTagWithWait(Optional ByVal Timeout_ms As Integer = 1500) As Boolean
-            Dim RetVal = CBool(0)
+            Dim RetVal = False
             Me.StopReadTag()
-            If mReadTagStopped.WaitOne(Timeout_ms, CBool(0)) Then
-                RetVal = CBool(1)
+            If mReadTagStopped.WaitOne(Timeout_ms, False) Then
+                RetVal = True
             Else
                 AppLogger.LogMsgUncond(LogLevel.Error, "Failed to stop read tag")
             End If
@@ -881,11 +880,11 @@ Namespace GalaxyTrack_Mobile
         End Sub
 
         Public Function StopInventoryWithWait(ByVal Timeout_ms As Integer) As Boolean
-            Dim RetVal = CBool(0)
+            Dim RetVal = False
             Me.StopInventory()
             ' Waits for HandleInventoryStop to set mReadTagStopped on the controller thread.
-            If mReadTagStopped.WaitOne(Timeout_ms, CBool(0)) Then
-                RetVal = CBool(1)
+            If mReadTagStopped.WaitOne(Timeout_ms, False) Then
+                RetVal = True
             Else
                 AppLogger.LogMsg(LogLevel.Error, "Failed to stop inventory")
             End If
@@ -906,11 +905,11 @@ Namespace GalaxyTrack_Mobile
         End Sub
 
         Public Function StopWriteTagWithWait(Optional ByVal Timeout_ms As Integer = 1500) As Boolean
-            Dim RetVal = CBool(0)
+            Dim RetVal = False
             Me.StopWriteTag()
             ' Waits for HandleWriteTagStop to set mWriteTagStopped on the controller thread.
-            If mWriteTagStopped.WaitOne(Timeout_ms, CBool(0)) Then
-                RetVal = CBool(1)
+            If mWriteTagStopped.WaitOne(Timeout_ms, False) Then
+                RetVal = True
             Else
                 AppLogger.LogMsgUncond(LogLevel.Error, "Failed to stop Write tag")
             End If
@@ -923,7 +922,7 @@ Namespace GalaxyTrack_Mobile
         End Sub
 
         Protected Overrides Sub ThreadMain()
-            Dim BreakFlag As Boolean = CBool(0)
+            Dim BreakFlag As Boolean = False
             Dim ShutdownWaitHandles() As WaitHandle = New WaitHandle() _
                 {ShutdownEvent, _
                     mCommandQueue.WaitDequeue, _
@@ -931,18 +930,18 @@ Namespace GalaxyTrack_Mobile
 
             Dim WaitCheckTime As Date = Now()
 
-            Dim DropOut As Boolean = CBool(0)
+            Dim DropOut As Boolean = False
             Dim I As Integer = 0
 
             Do
                 Try
                     ' Waiting on ShutdownEvent for ThreadSleep (250 ms) paces each pass. It also
                     ' ends the loop within that time once shutdown is signalled.
-                    If ShutdownEvent.WaitOne(ThreadSleep, CBool(0)) = True Then
-                        BreakFlag = CBool(1)
+                    If ShutdownEvent.WaitOne(ThreadSleep, False) = True Then
+                        BreakFlag = True
                         Continue Do
                     End If
-                    If Me.IsConnected() = CBool(0) Then
+                    If Me.IsConnected() = False Then
                         ' While disconnected, a pass only tries to connect. Queued commands wait
                         ' until the link is up.
                         ConnectToReader()
@@ -950,34 +949,34 @@ Namespace GalaxyTrack_Mobile
                         I = 0
                         ' All pending commands are handled each pass, including ones the handlers
                         ' enqueue themselves, such as WriteTagStop.
-                        Do While mCommandQueue.IsEmpty() = CBool(0)
+                        Do While mCommandQueue.IsEmpty() = False
                             HandleCommand(mCommandQueue.Dequeue())
                         Loop
 
-                        Do While mTagEventQueue.IsEmpty() = CBool(0) AndAlso _
+                        Do While mTagEventQueue.IsEmpty() = False AndAlso _
                             I <= 4
 
                             HandleTagReport(mTagEventQueue.Dequeue())
                             I += 1
                         Loop
 
-                        DropOut = CBool(0)
+                        DropOut = False
                         WaitCheckTime = Now().AddMilliseconds(mWakeupInterval)
                         Do
                             For I = 0 To ShutdownWaitHandles.Count() - 1
-                                DropOut = DropOut OrElse ShutdownWaitHandles(I).WaitOne(100, CBool(0))
+                                DropOut = DropOut OrElse ShutdownWaitHandles(I).WaitOne(100, False)
                             Next I
                             ' This is the keep-alive probe. After mWakeupInterval, a failed
                             ' GetSupportedVersion marks the controller Faulted and disconnects, so
                             ' the next pass reconnects.
                             If Now().CompareTo(WaitCheckTime) > 0 Then
-                                DropOut = CBool(1)
-                                If mLLRPComm.GetSupportedVersion(CType(1, UInt16), CType(1, UInt16)) = CBool(0) Then
+                                DropOut = True
+                                If mLLRPComm.GetSupportedVersion(CType(1, UInt16), CType(1, UInt16)) = False Then
                                     SetState(CtrlState.Faulted)
                                     DisconnectReader()
                                 End If
                             End If
-                        Loop While DropOut = CBool(0)
+                        Loop While DropOut = False
                     End If
                 Catch ex As Exception
                     ' Any exception marks the controller Faulted and the loop continues. It
@@ -986,7 +985,7 @@ Namespace GalaxyTrack_Mobile
                     AppLogger.LogMsg(LogLevel.Error, "LLRPControl: ThreadMin: {0}", ex.Message)
                 End Try
 
-            Loop While BreakFlag = CBool(0)
+            Loop While BreakFlag = False
 
             ' This runs once after shutdown. DisconnectReader resets the reader before closing the
             ' link.
@@ -1000,32 +999,32 @@ Namespace GalaxyTrack_Mobile
             Select Case Cmd.EventId
                 Case CtrlEventId.ReadTag
                     SetState(CtrlState.ReadingTag)
-                    Dim Ok = Me.HandleReadTagRequest(CType(Cmd.Data, ReadTagRequest))
+                    Me.HandleReadTagRequest(CType(Cmd.Data, ReadTagRequest))
                 Case CtrlEventId.CancelReadTag
                     SetState(CtrlState.Stopped)
-                    Dim Ok = Me.HandleCancelReadTagRequest(CType(Cmd.Data, ReadTagRequest))
+                    Me.HandleCancelReadTagRequest(CType(Cmd.Data, ReadTagRequest))
                 Case CtrlEventId.ReadTagStart
                     SetState(CtrlState.ReadingTag)
-                    Dim Ok = Me.HandleReadTagStart()
+                    Me.HandleReadTagStart()
                 Case CtrlEventId.TagsRead
                     RaiseEvent RFIDTagsRead(Me, CType(Cmd.Data, List(Of TagActivity)))
                 Case CtrlEventId.InventoryStop, CtrlEventId.ReadTagStop
-                    Dim Ok = Me.HandleInventoryStop()
+                    Me.HandleInventoryStop()
                     SetState(CtrlState.Stopped)
                 Case CtrlEventId.WriteTagStart
                     SetState(CtrlState.WritingTag)
-                    Dim Ok = Me.HandleWriteTagRequest( _
+                    Me.HandleWriteTagRequest( _
                         DirectCast(Cmd.Data, WriteTagRequest))
                 Case CtrlEventId.TagWritten
                     ' StopWriteTag only queues WriteTagStop. That command is handled later in the
                     ' same drain loop, after WriteDataResponse has been raised.
                     Me.StopWriteTag()
-                    RaiseEvent WriteDataResponse(Me, CType(1, Boolean), TryCast(Cmd.Data, EPCEncoding), Nothing)
+                    RaiseEvent WriteDataResponse(Me, True, TryCast(Cmd.Data, EPCEncoding), Nothing)
                 Case CtrlEventId.TagWriteFailed, CtrlEventId.TagWriteVerifyFailed
                     Me.StopWriteTag()
                     ' Data must be non-null here; every producer of these events passes a message
                     ' string.
-                    RaiseEvent WriteDataResponse(Me, CType(0, Boolean), Nothing, Cmd.Data.ToString())
+                    RaiseEvent WriteDataResponse(Me, False, Nothing, Cmd.Data.ToString())
                 Case CtrlEventId.WriteTagStop
                     SetState(CtrlState.Stopped)
                     Me.HandleWriteTagStop()
@@ -1042,7 +1041,7 @@ Namespace GalaxyTrack_Mobile
 
         Private Sub ConnectToReader()
             Me.SetState(CtrlState.Initializing)
-            Dim Connected As Boolean = CBool(0)
+            Dim Connected As Boolean = False
 
             ' The IP address wins over the serial port when both are set.
             If Not String.IsNullOrEmpty(Me.mIPAddress) Then
@@ -1051,7 +1050,7 @@ Namespace GalaxyTrack_Mobile
                 Connected = Me.ConnectToReader(Me.mPortName, Me.mBaudRate)
             End If
 
-            If Connected = CBool(0) Then
+            If Connected = False Then
                 Me.SetState(CtrlState.Stopped)
                 ' This pauses before the next attempt. With the 250 ms shutdown wait, a failed
                 ' connect retries about every 1.25 s.
@@ -1060,8 +1059,8 @@ Namespace GalaxyTrack_Mobile
                 ' If InitDevice fails, DisconnectReader raises ConnectionStatusChanged(False) even
                 ' though True was never raised for this attempt.
                 If Me.InitDevice() Then
-                    Me.mWasConnected = CBool(1)
-                    RaiseEvent ConnectionStatusChanged(CBool(1))
+                    Me.mWasConnected = True
+                    RaiseEvent ConnectionStatusChanged(True)
                     Me.SetState(CtrlState.Idle)
                 Else
                     Me.DisconnectReader()
@@ -1112,7 +1111,7 @@ Namespace GalaxyTrack_Mobile
 
         Private Sub DisconnectReader()
             ' This is raised on every call, including when already disconnected and at shutdown.
-            RaiseEvent ConnectionStatusChanged(CBool(0))
+            RaiseEvent ConnectionStatusChanged(False)
             If Not mLLRPComm Is Nothing Then
                 ' Handlers are detached before the reset, so reports produced during it are not
                 ' queued. RemoveHandler with a new delegate works because delegates compare by
@@ -1127,7 +1126,7 @@ Namespace GalaxyTrack_Mobile
                 If Me.mLLRPComm.IsConnected() Then
                     ' The reader is reset to factory defaults with all specs deleted before the
                     ' link closes.
-                    Dim Ok As Boolean = Me.ResetDevice()
+                    Me.ResetDevice()
                     mLLRPComm.Disconnect()
                 End If
                 mLLRPComm = Nothing
@@ -1150,7 +1149,7 @@ Namespace GalaxyTrack_Mobile
             If RetVal = True Then
                 ' A reader reporting no antennas or no transmit power levels cannot be configured,
                 ' so initialization fails.
-                RetVal = If(Me.mNumAntennas > 0 AndAlso Me.mTxPowerList.Count > 0, CBool(1), CBool(0))
+                RetVal = Me.mNumAntennas > 0 AndAlso Me.mTxPowerList.Count > 0
             End If
             If RetVal = True Then RetVal = Me.SetReaderConfiguration()
             If RetVal = True Then
@@ -1177,28 +1176,28 @@ Namespace GalaxyTrack_Mobile
                 For Each Param As Parameter In Params
                     Select Case Param.Type
                         Case ParameterType.Identification
-                            Dim DeviceCap As Identification = DirectCast(Param, Identification)
-                            Select Case DeviceCap.IDType
+                            Dim ReaderIdent As Identification = DirectCast(Param, Identification)
+                            Select Case ReaderIdent.IDType
                                 ' A MAC-EUI64 id is shown as hex, two digits per byte.
                                 Case IdentificationType.MAC_EUI64
                                     ' ID is the reader's MAC-EUI64 ...
-                                    mId = ArrayEx.AsString(Of Byte)(DeviceCap.ReaderID.ToArray(), "X2")
+                                    mId = ArrayEx.AsString(Of Byte)(ReaderIdent.ReaderID.ToArray(), "X2")
                                 Case IdentificationType.EPC
                                     ' ID is an EPC ...
-                                    mId = String.Format("EPC-{0}: {1}", DeviceCap.ReaderID.Count() * 8, _
-                                        ArrayEx.AsString(Of Byte)(DeviceCap.ReaderID.ToArray(), "X2", ""))
+                                    mId = String.Format("EPC-{0}: {1}", ReaderIdent.ReaderID.Count() * 8, _
+                                        ArrayEx.AsString(Of Byte)(ReaderIdent.ReaderID.ToArray(), "X2", ""))
                                 Case Else
                                     ' ID is ASCII ...
-                                    mId = ArrayEx.AsString(Of Byte)(DeviceCap.ReaderID.ToArray(), "")
+                                    mId = ArrayEx.AsString(Of Byte)(ReaderIdent.ReaderID.ToArray(), "")
                             End Select
                     End Select
                 Next
-                Return CBool(1)
+                Return True
             End If
 
             ' Read command failed.  Should never happen:
             AppLogger.LogMsg(LogLevel.Error, "Read Reader Identification failed")
-            Return CBool(0)
+            Return False
         End Function
 
         Protected Function GetReaderCapabilities() As Boolean
@@ -1211,7 +1210,7 @@ Namespace GalaxyTrack_Mobile
             Dim Caps As List(Of Parameter) = Nothing
             If Me.mLLRPComm.GetReaderCapabilities( _
                 GetReaderCapabilitiesRequestedData.All, _
-                Caps) = CBool(1) Then
+                Caps) = True Then
 
                 For Each Param As Parameter In Caps
                     Select Case Param.Type
@@ -1261,10 +1260,10 @@ Namespace GalaxyTrack_Mobile
 
                     End Select
                 Next Param
-                Return CBool(1)
+                Return True
             End If
             AppLogger.LogMsg(LogLevel.Error, "Failed to read the reader capabilities")
-            Return CBool(0)
+            Return False
         End Function
 
         Protected Function SetReaderConfiguration() As Boolean
@@ -1272,19 +1271,19 @@ Namespace GalaxyTrack_Mobile
             Dim ReaderEventNtfSpec As New ReaderEventNotificationSpec()
 
             ReaderEventNtfSpec.EventNotificationState.Add( _
-             New EventNotificationState(NotificationEventType.Upon_Hopping_To_Next_Channel, CBool(1)))
+             New EventNotificationState(NotificationEventType.Upon_Hopping_To_Next_Channel, True))
 
             ReaderEventNtfSpec.EventNotificationState.Add( _
-             New EventNotificationState(NotificationEventType.GPI_Event, CBool(1)))
+             New EventNotificationState(NotificationEventType.GPI_Event, True))
 
             ReaderEventNtfSpec.EventNotificationState.Add( _
-             New EventNotificationState(NotificationEventType.ROSpec_Event, CBool(1)))
+             New EventNotificationState(NotificationEventType.ROSpec_Event, True))
 
             ReaderEventNtfSpec.EventNotificationState.Add( _
-             New EventNotificationState(NotificationEventType.Report_Buffer_Fill_Warning, CBool(1)))
+             New EventNotificationState(NotificationEventType.Report_Buffer_Fill_Warning, True))
 
             ReaderEventNtfSpec.EventNotificationState.Add( _
-             New EventNotificationState(NotificationEventType.Reader_Exception_Event, CBool(1)))
+             New EventNotificationState(NotificationEventType.Reader_Exception_Event, True))
 
             ' The defaults are snapped to the nearest table entries. The -52 dBm default looks up
             ' sensitivity value 28.
@@ -1300,12 +1299,12 @@ Namespace GalaxyTrack_Mobile
                 New RFTransmitter(1, 1, TxPowerIndex))
 
             ' Add C1G2IC information for the antenna ...
-            Dim C1G2IC As New C1G2InventoryCommand(CBool(0))
+            Dim C1G2IC As New C1G2InventoryCommand(False)
             C1G2IC.SubParameters.Add(New C1G2RFControl(3, 0))
             C1G2IC.SubParameters.Add(New C1G2SingulationControl(0, 0, 0))
             AntennaConfig.AirProtocolInventoryCommandSettings.Add(C1G2IC)
 
-            Dim SetConfigCmd As New SET_READER_CONFIG(0, CBool(0))
+            Dim SetConfigCmd As New SET_READER_CONFIG(0, False)
             SetConfigCmd.SubParameters.Add(ReaderEventNtfSpec)
             SetConfigCmd.SubParameters.Add(AntennaConfig)
 
@@ -1319,14 +1318,14 @@ Namespace GalaxyTrack_Mobile
 
             ' The result stays True on every path. A failure status or error message is only
             ' logged, and InitDevice continues.
-            Dim RetVal As Boolean = CBool(1)
+            Dim RetVal As Boolean = True
 
             If Not ResponseMessage Is Nothing Then
                 Dim SetReaderConfigResp As SET_READER_CONFIG_RESPONSE = _
                     TryCast(ResponseMessage, SET_READER_CONFIG_RESPONSE)
                 If Not SetReaderConfigResp Is Nothing Then
                     If SetReaderConfigResp.LLRPStatus.StatusCode = StatusCode.M_Success Then
-                        RetVal = CBool(1)
+                        RetVal = True
                     Else
                         AppLogger.LogMsg(LogLevel.Error, "SET_READER_CONFIG returned a failure status code: {0}", SetReaderConfigResp.LLRPStatus.ToString())
                     End If
@@ -1342,7 +1341,7 @@ Namespace GalaxyTrack_Mobile
 
         Protected Function DeleteAllSpecs() As Boolean
             ' Delete all ROSpecs reader events ...
-            Dim RetVal As Boolean = CBool(0)
+            Dim RetVal As Boolean = False
             ' Id 0 addresses all specs, as LLRP defines. The returned value reflects only the
             ' AccessSpec deletion.
             RetVal = Me.mLLRPComm.DeleteROSpec(0)
@@ -1358,7 +1357,7 @@ Namespace GalaxyTrack_Mobile
             If Not ROAccessReport Is Nothing Then
                 ' This only queues the report; HandleTagReport processes it on the controller
                 ' thread. A Nothing list is still queued and is logged there.
-                Me.mTagEventQueue.Enqueue(ROAccessReport.TagReportData(), CBool(0))
+                Me.mTagEventQueue.Enqueue(ROAccessReport.TagReportData(), False)
             End If
         End Sub
 
@@ -1408,7 +1407,7 @@ Namespace GalaxyTrack_Mobile
                 New ROSpecStopTrigger(ROSpecStopTriggerType.Null, 0)
 
             Dim AISpecStopTrigger As New AISpecStopTrigger(AISpecStopTriggerType.Null, 0)
-            Dim C1G2IC As New C1G2InventoryCommand(CBool(0))
+            Dim C1G2IC As New C1G2InventoryCommand(False)
 
             If FilterMotoTag Then
                 Dim Filter As New C1G2Filter()
@@ -1439,20 +1438,20 @@ Namespace GalaxyTrack_Mobile
             AISpec1.SubParameters.Add(InvParamSpec)
 
             Dim TagReportContent As New TagReportContentSelector()
-            TagReportContent.EnableAccessSpecID = CBool(0)
+            TagReportContent.EnableAccessSpecID = False
             ' Only antenna id and peak RSSI are switched on, and TagActivity is built from both.
-            TagReportContent.EnableAntennaID = CBool(1)
-            TagReportContent.EnableChannelIndex = CBool(0)
-            TagReportContent.EnableFirstSeenTimestamp = CBool(0)
-            TagReportContent.EnableInventoryParameterSpecID = CBool(0)
-            TagReportContent.EnableLastSeenTimestamp = CBool(0)
-            TagReportContent.EnablePeakRSSI = CBool(1)
-            TagReportContent.EnableROSpecID = CBool(0)
-            TagReportContent.EnableSpecIndex = CBool(0)
-            TagReportContent.EnableTagSeenCount = CBool(0)
+            TagReportContent.EnableAntennaID = True
+            TagReportContent.EnableChannelIndex = False
+            TagReportContent.EnableFirstSeenTimestamp = False
+            TagReportContent.EnableInventoryParameterSpecID = False
+            TagReportContent.EnableLastSeenTimestamp = False
+            TagReportContent.EnablePeakRSSI = True
+            TagReportContent.EnableROSpecID = False
+            TagReportContent.EnableSpecIndex = False
+            TagReportContent.EnableTagSeenCount = False
 
             Dim C1G2EPCMemSel As New C1G2EPCMemorySelector( _
-                CBool(0), CBool(0))
+                False, False)
             TagReportContent.SubParameters.Add(C1G2EPCMemSel)
 
             ' With N = 1 the reader reports after each tag, so HandleTagReport mostly sees small
@@ -1482,7 +1481,7 @@ Namespace GalaxyTrack_Mobile
             Dim AISpecStopTrigger As AISpecStopTrigger = _
                 New AISpecStopTrigger(AISpecStopTriggerType.Duration, DurationTime_ms)
 
-            Dim C1G2IC As New C1G2InventoryCommand(CBool(0))
+            Dim C1G2IC As New C1G2InventoryCommand(False)
 
             If FilterMotoTag Then
                 Dim C1G2Filter As C1G2Filter = New C1G2Filter
@@ -1519,19 +1518,19 @@ Namespace GalaxyTrack_Mobile
             AISpec1.SubParameters.Add(InvParamSpec)
 
             Dim TagReportContent As New TagReportContentSelector()
-            TagReportContent.EnableAccessSpecID = CBool(0)
-            TagReportContent.EnableAntennaID = CBool(1)
-            TagReportContent.EnableChannelIndex = CBool(0)
-            TagReportContent.EnableFirstSeenTimestamp = CBool(0)
-            TagReportContent.EnableInventoryParameterSpecID = CBool(0)
-            TagReportContent.EnableLastSeenTimestamp = CBool(0)
-            TagReportContent.EnablePeakRSSI = CBool(1)
-            TagReportContent.EnableROSpecID = CBool(0)
-            TagReportContent.EnableSpecIndex = CBool(0)
-            TagReportContent.EnableTagSeenCount = CBool(0)
+            TagReportContent.EnableAccessSpecID = False
+            TagReportContent.EnableAntennaID = True
+            TagReportContent.EnableChannelIndex = False
+            TagReportContent.EnableFirstSeenTimestamp = False
+            TagReportContent.EnableInventoryParameterSpecID = False
+            TagReportContent.EnableLastSeenTimestamp = False
+            TagReportContent.EnablePeakRSSI = True
+            TagReportContent.EnableROSpecID = False
+            TagReportContent.EnableSpecIndex = False
+            TagReportContent.EnableTagSeenCount = False
 
             Dim C1G2EPCMemSel As New C1G2EPCMemorySelector( _
-                CBool(0), CBool(0))
+                False, False)
             TagReportContent.SubParameters.Add(C1G2EPCMemSel)
 
             Dim ROReportSpec As New ROReportSpec( _
@@ -1558,7 +1557,7 @@ Namespace GalaxyTrack_Mobile
                 New AISpecStopTrigger(AISpecStopTriggerType.Null, _
                     0)
 
-            Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(CBool(0))
+            Dim C1G2IC As C1G2InventoryCommand = New C1G2InventoryCommand(False)
 
             C1G2IC.SubParameters.Add(New C1G2RFControl(3, 0))
             C1G2IC.SubParameters.Add(New C1G2SingulationControl(0, 0, 0))
@@ -1581,19 +1580,19 @@ Namespace GalaxyTrack_Mobile
             AISpec1.SubParameters.Add(InvParamSpec)
 
             Dim TagReportContent As New TagReportContentSelector()
-            TagReportContent.EnableAccessSpecID = CBool(0)
-            TagReportContent.EnableAntennaID = CBool(1)
-            TagReportContent.EnableChannelIndex = CBool(0)
-            TagReportContent.EnableFirstSeenTimestamp = CBool(0)
-            TagReportContent.EnableInventoryParameterSpecID = CBool(0)
-            TagReportContent.EnableLastSeenTimestamp = CBool(0)
-            TagReportContent.EnablePeakRSSI = CBool(1)
-            TagReportContent.EnableROSpecID = CBool(0)
-            TagReportContent.EnableSpecIndex = CBool(0)
-            TagReportContent.EnableTagSeenCount = CBool(0)
+            TagReportContent.EnableAccessSpecID = False
+            TagReportContent.EnableAntennaID = True
+            TagReportContent.EnableChannelIndex = False
+            TagReportContent.EnableFirstSeenTimestamp = False
+            TagReportContent.EnableInventoryParameterSpecID = False
+            TagReportContent.EnableLastSeenTimestamp = False
+            TagReportContent.EnablePeakRSSI = True
+            TagReportContent.EnableROSpecID = False
+            TagReportContent.EnableSpecIndex = False
+            TagReportContent.EnableTagSeenCount = False
 
             Dim C1G2EPCMemSel As New C1G2EPCMemorySelector( _
-                CBool(0), CBool(0))
+                False, False)
             TagReportContent.SubParameters.Add(C1G2EPCMemSel)
 
             Dim ROReportSpec1 As New ROReportSpec( _
@@ -1619,7 +1618,7 @@ Namespace GalaxyTrack_Mobile
 
             Dim C1G2TagSpec As New C1G2TagSpec()
             C1G2TagSpec.SubParameters.Add(New C1G2TargetTag( _
-                C1G2MemoryBank.TID, CBool(1), 32, 0, Nothing, 0, Nothing))
+                C1G2MemoryBank.TID, True, 32, 0, Nothing, 0, Nothing))
 
             Dim AccessCmd As New AccessCommand()
             AccessCmd.SubParameters.Add(C1G2TagSpec)
@@ -1668,13 +1667,13 @@ Namespace GalaxyTrack_Mobile
 
             C1G2TagSpec.SubParameters.Add( _
                 New C1G2TargetTag( _
-                    C1G2MemoryBank.TID, CBool(1), 32, TagTIDLenInBits, _
+                    C1G2MemoryBank.TID, True, 32, TagTIDLenInBits, _
                     TagTIDBytesMask, TagTIDLenInBits, TagTIDToEncode))
 
 
             C1G2TagSpec.SubParameters.Add( _
                 New C1G2TargetTag( _
-                    C1G2MemoryBank.EPC, CBool(1), 32, TagDataLenInBits, _
+                    C1G2MemoryBank.EPC, True, 32, TagDataLenInBits, _
                     TagDataBytesMask, TagDataLenInBits, DirectCast(TagDataToWrite, EPCMemory).GetFullDataAsBytes()))
 
             Dim AccessCmd As New AccessCommand()
@@ -1717,12 +1716,12 @@ Namespace GalaxyTrack_Mobile
 
             C1G2TagSpec.SubParameters.Add( _
                 New C1G2TargetTag( _
-                    C1G2MemoryBank.EPC, CBool(1), 32, EPCLenInBits, _
+                    C1G2MemoryBank.EPC, True, 32, EPCLenInBits, _
                     EPCBytesMask, EPCLenInBits, DirectCast(TagToEncode, EPCMemory).GetFullDataAsBytes()))
 
             C1G2TagSpec.SubParameters.Add( _
                 New C1G2TargetTag( _
-                    C1G2MemoryBank.EPC, CBool(1), 32, EPCLenInBits, _
+                    C1G2MemoryBank.EPC, True, 32, EPCLenInBits, _
                     EPCBytesMask, EPCLenInBits, DirectCast(TagDataToWrite, EPCMemory).GetFullDataAsBytes()))
 
             Dim AccessCmd As New AccessCommand()
@@ -1757,7 +1756,7 @@ Namespace GalaxyTrack_Mobile
             Dim C1G2TagSpec As New C1G2TagSpec()
             C1G2TagSpec.SubParameters.Add( _
                 New C1G2TargetTag( _
-                    C1G2MemoryBank.TID, CBool(1), 32, 0, _
+                    C1G2MemoryBank.TID, True, 32, 0, _
                     New Byte() {&HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, _
                       &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF}, 0, _
                     DirectCast(TagToEncode, EPCMemory).GetFullDataAsBytes()))
@@ -1917,12 +1916,12 @@ Namespace GalaxyTrack_Mobile
                         ' While waiting to instruct the system to kill the tag
                     Case WriteTagRequest.TagStatus.None
                         ' While waiting to instruct the write TID to the tag.  ROSpecId must match.
-                        If ROSpecId = CType(301, UInt32) Then
+                        If ROSpecId = 301 Then
                             HandleNewTagReads(TagList)
                         End If
                     Case WriteTagRequest.TagStatus.Read
                         ' While waiting to instruct the write new EPC to the tag. ROSpecId must match.
-                        If ROSpecId = CType(302, UInt32) Then
+                        If ROSpecId = 302 Then
                             HandleWriteTagResponse(TagList)
                         End If
                     ' In WriteError no batch is acted on. The write timer is still running, so the
@@ -1931,7 +1930,7 @@ Namespace GalaxyTrack_Mobile
                     Case WriteTagRequest.TagStatus.WriteError
                     Case WriteTagRequest.TagStatus.WriteSuccess
                         ' While waiting to verify that the tag has been updated.  ROSpecId must match.
-                        If ROSpecId = CType(303, UInt32) Then
+                        If ROSpecId = 303 Then
                             HandleVerifyTagRead(TagList)
                         End If
                 End Select
@@ -1945,7 +1944,7 @@ Namespace GalaxyTrack_Mobile
             Me.DeleteAllSpecs()
             ' Prior specs are already deleted even when WTR is Nothing.
             If WTR Is Nothing Then
-                Return CBool(0)
+                Return False
             End If
 
             ' The request is rebuilt through the copy constructor and has no timer until
@@ -1956,7 +1955,7 @@ Namespace GalaxyTrack_Mobile
             ' Specs use fixed ids, so every stage deletes all specs before adding new ones under
             ' those ids. This ROSpec runs its AISpec for 25000 ms, and AccessSpec 301 reads the
             ' tag's TID.
-            Me.mROSpec = Me.BuildROSpec(301, 25000, CBool(0))
+            Me.mROSpec = Me.BuildROSpec(301, 25000, False)
             Me.mASpec = Me.BuildReadTIDAccessSpec(301, Me.mWriteTagReq.AntennaId, Me.mROSpec.ROSpecID)
             ' The ROSpec is added before the AccessSpec that names its id. The AccessSpec is
             ' enabled before the ROSpec starts, so the first inventory round already carries the
@@ -1980,7 +1979,7 @@ Namespace GalaxyTrack_Mobile
                 Me.mCommandQueue.Enqueue(New CtrlEvent(CtrlEventId.TagWriteFailed, "TAG TID NOT READ"))
             Else
                 ' Specs are deleted first so the fixed ids can be added again.
-                Dim RetVal = Me.DeleteAllSpecs()
+                Me.DeleteAllSpecs()
 
                 Me.mWriteTagReq.Status = WriteTagRequest.TagStatus.Read
                 ' The first tag of the batch becomes the write target. Its TID comes from the read
@@ -1999,10 +1998,10 @@ Namespace GalaxyTrack_Mobile
                         mWriteTagReq.AntennaId, _
                         mROSpec.ROSpecID)
 
-                RetVal = Me.mLLRPComm.AddROSpec(Me.mROSpec)
+                Me.mLLRPComm.AddROSpec(Me.mROSpec)
                 Me.mLLRPComm.AddAccessSpec(mAccessSpec)
                 Me.mLLRPComm.EnableAccessSpec(Me.mAccessSpec.AccessSpecID())
-                RetVal = Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
+                Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
                 Me.mLLRPComm.StartROSpec(Me.mROSpec.ROSpecID())
 
                 ' This one-shot timer starts after the write spec is running. It fires after
@@ -2027,18 +2026,18 @@ Namespace GalaxyTrack_Mobile
                         ' own.
                         Me.mWriteTagReq.KillTimer()
                         ' Remove the prior ROSpec and AccessSpec ...
-                        Dim Ok As Boolean = Me.DeleteAllSpecs()
+                        Me.DeleteAllSpecs()
 
                         Me.mWriteTagReq.Status = LLRPControl.WriteTagRequest.TagStatus.WriteSuccess
                         ' The verify stage uses a fixed AISpec duration of 25000 ms, independent
                         ' of the request's Timeout_ms.
-                        Me.mROSpec = Me.BuildROSpec(303, 25000, CBool(0))
+                        Me.mROSpec = Me.BuildROSpec(303, 25000, False)
                         Me.mAccessSpec = Me.BuildReadTIDAccessSpec(303, Me.mWriteTagReq.AntennaId, Me.mROSpec.ROSpecID)
                         Me.mLLRPComm.AddROSpec(Me.mROSpec)
-                        Dim RetVal = Me.mLLRPComm.AddAccessSpec(Me.mAccessSpec)
-                        RetVal = Me.mLLRPComm.EnableAccessSpec(Me.mAccessSpec.AccessSpecID())
-                        RetVal = Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
-                        RetVal = Me.mLLRPComm.StartROSpec(Me.mROSpec.ROSpecID())
+                        Me.mLLRPComm.AddAccessSpec(Me.mAccessSpec)
+                        Me.mLLRPComm.EnableAccessSpec(Me.mAccessSpec.AccessSpecID())
+                        Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
+                        Me.mLLRPComm.StartROSpec(Me.mROSpec.ROSpecID())
                     End If
 
                 Else
@@ -2084,7 +2083,7 @@ Namespace GalaxyTrack_Mobile
             ' Delete any prior specs for the device ...
             Me.DeleteAllSpecs()
 
-            Me.mROSpec = Me.BuildROSpec(209, CBool(0))
+            Me.mROSpec = Me.BuildROSpec(209, False)
             Dim RetVal = Me.mLLRPComm.AddROSpec(Me.mROSpec)
             RetVal = Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
             RetVal = Me.mLLRPComm.StartROSpec(Me.mROSpec.ROSpecID())
@@ -2098,7 +2097,7 @@ Namespace GalaxyTrack_Mobile
             Dim RetVal = Me.DeleteAllSpecs()
 
             ' Create a new ROSpec
-            Me.mROSpec = Me.BuildROSpec(209, ReadTagReq.DurationTime_ms, CBool(0))
+            Me.mROSpec = Me.BuildROSpec(209, ReadTagReq.DurationTime_ms, False)
             RetVal = Me.mLLRPComm.AddROSpec(Me.mROSpec)
             RetVal = Me.mLLRPComm.EnableROSpec(Me.mROSpec.ROSpecID())
             RetVal = Me.mLLRPComm.StartROSpec(Me.mROSpec.ROSpecID())
@@ -2161,7 +2160,7 @@ Namespace GalaxyTrack_Mobile
             Public Antenna As Integer
             Public RSSI As SByte
             Public SerializedTID As List(Of UShort)
-            Public IsWriteSuccess As Boolean = CBool(0)
+            Public IsWriteSuccess As Boolean = False
             Public WriteResult As C1G2WriteOpSpecResult
 
             Public Sub New(ByVal Tag As EPCEncoding, ByVal Ant As Integer, ByVal RSSI As SByte)
