@@ -81,7 +81,7 @@ Public Class frmInitSpaTag
 
         If (Not Me.m_BarcodeCtrl.InitBarcode()) Then
 
-            Dim result As DialogResult = MessageBox.Show("Barcode components failed to initialize, and cannot be used. Active barcode components are not compatible with all devices, and will cause this error if your device is pre-Symbol 85 series. In order to use active barcode functions, press 'OK' to install the missing components. Press 'Cancel' to close this program.", _
+            MessageBox.Show("Barcode components failed to initialize, and cannot be used. Active barcode components are not compatible with all devices, and will cause this error if your device is pre-Symbol 85 series. In order to use active barcode functions, press 'OK' to install the missing components. Press 'Cancel' to close this program.", _
                             "Barcode Init Failed", _
                             MessageBoxButtons.OKCancel, _
                             MessageBoxIcon.Exclamation, _
@@ -169,7 +169,7 @@ Public Class frmInitSpaTag
 
             ' Waits up to 2000 ms for the reader to shut down. The handlers stay attached during
             ' that wait.
-            Dim bReturn As Boolean = Me.m_llrpCtrl.ShutdownWithWait(2000)
+            Me.m_llrpCtrl.ShutdownWithWait(2000)
 
             RemoveHandler Me.m_llrpCtrl.ConnectionStatusChanged, AddressOf ConnectionStatusChanged
             RemoveHandler Me.m_llrpCtrl.RFIDTagsRead, AddressOf RFIDTag_Reading
@@ -327,7 +327,7 @@ Public Class frmInitSpaTag
 
             If Me.InvokeRequired Then
 
-                Dim result As IAsyncResult = Me.BeginInvoke(New LLRPControl.ConnectionStatusChangedDelegate(AddressOf ConnectionStatusChanged), bConnected)
+                Me.BeginInvoke(New LLRPControl.ConnectionStatusChangedDelegate(AddressOf ConnectionStatusChanged), bConnected)
 
                 Exit Sub
 
@@ -422,13 +422,13 @@ Public Class frmInitSpaTag
 #Region "Write RFID"
 
 
-    Private Sub WriteDataResponseHandler(ByVal ctrl As LLRPControl, ByVal bIsSuccess As Boolean, ByVal encodingType As EPCEncoding, ByVal nextLogicalTagValue As String)
+    Private Sub WriteDataResponseHandler(ByVal ctrl As LLRPControl, ByVal bIsSuccess As Boolean, ByVal dataWritten As EPCEncoding, ByVal failedMsg As String)
 
         ' Reader events can arrive off the UI thread. BeginInvoke queues the same call on the UI
         ' thread and returns without waiting.
         If InvokeRequired Then
 
-            Dim result As IAsyncResult = BeginInvoke(New LLRPControl.WriteDataResponseDelegate(AddressOf WriteDataResponseHandler), ctrl, bIsSuccess, encodingType, nextLogicalTagValue)
+            BeginInvoke(New LLRPControl.WriteDataResponseDelegate(AddressOf WriteDataResponseHandler), ctrl, bIsSuccess, dataWritten, failedMsg)
 
         Else
 
@@ -460,7 +460,7 @@ Public Class frmInitSpaTag
 
                 Me.WriteStatusTextBox.Text = "Write Successful"
 
-                ' m_epcAddress was built by InitializeFilter when the button was clicked. The
+                ' m_epcAddress was built by InitializeEpcAddress when the button was clicked. The
                 ' observation must be made before ChangeScanState(Scanning) below, because that
                 ' sets m_epcAddress to Nothing.
                 Dim observation As New TagObservation(DateTime.Now, m_epcAddress, "", 0, 0, TagObservation.ObservationType.sgtin396)
@@ -477,9 +477,9 @@ Public Class frmInitSpaTag
                 ' On failure the state stays Stopped, so the same address can be written again
                 ' with the re-enabled button. The timer is not started, so this text stays until
                 ' the next write clears it.
-                Me.WriteStatusTextBox.Text = "Write Unsuccessful" & nextLogicalTagValue
+                Me.WriteStatusTextBox.Text = "Write Unsuccessful" & failedMsg
 
-                AppLogger.LogMsg(LogLevel.Error, "Write Unsuccessful: {0}", nextLogicalTagValue)
+                AppLogger.LogMsg(LogLevel.Error, "Write Unsuccessful: {0}", failedMsg)
 
             End If
 
@@ -488,7 +488,7 @@ Public Class frmInitSpaTag
     End Sub
 
 
-    Private Sub InitializeFilter()
+    Private Sub InitializeEpcAddress()
         ' The address comes from m_sTagValue, either scanned or typed and validated. Date.Now is
         ' taken at write time.
         m_epcAddress = New BRIREZO96(BRIREZO96.FilterValues.Taggant, Date.Now, m_sTagValue)
@@ -506,7 +506,7 @@ Public Class frmInitSpaTag
     ''' <remarks></remarks>
     Private Sub ConnectStatus_Update(ByVal ctrl As Object, ByVal bConnected As Boolean)
         If Me.InvokeRequired Then
-            Dim result As IAsyncResult = Me.BeginInvoke(New RenleTro.GalaxyTrack.IxreLia.Core.CoreControl.ConnectionStatusChangedDelegate(AddressOf ConnectStatus_Update), ctrl, bConnected)
+            Me.BeginInvoke(New RenleTro.GalaxyTrack.IxreLia.Core.CoreControl.ConnectionStatusChangedDelegate(AddressOf ConnectStatus_Update), ctrl, bConnected)
         Else
             Me.UpdateHostStatus()
         End If
@@ -547,14 +547,14 @@ Public Class frmInitSpaTag
 
 #Region "Scan State"
 
-    Private Sub ChangeScanState(ByVal btnScanState As ScanState)
+    Private Sub ChangeScanState(ByVal newState As ScanState)
         ' Asking for the current state does nothing. A second Scanning request neither restarts
         ' the scanner nor clears the fields.
-        If m_ScanState = btnScanState Then
+        If m_ScanState = newState Then
             Exit Sub
         End If
 
-        m_ScanState = btnScanState
+        m_ScanState = newState
 
         Select Case m_ScanState
 
@@ -611,12 +611,12 @@ Public Class frmInitSpaTag
         Me.WriteStatusTextBox.Text = Nothing
         Me.ReaderStatusLabel.Text = Nothing
         ' m_epcAddress must be built before StartWriteTag, which is passed that address.
-        Me.InitializeFilter()
+        Me.InitializeEpcAddress()
         m_llrpCtrl.ClearAntennaConfiguration()
         ' The antenna is reconfigured before each write, so the current InitAntennaPower setting
         ' is used.
         m_llrpCtrl.SetAntennaConfiguration(1, SettingsModule.Settings.InitAntennaPower, 33)
-        Me.m_llrpCtrl.StartWriteTag(CUShort(1), CUInt(2000), m_epcAddress)
+        Me.m_llrpCtrl.StartWriteTag(1, 2000, m_epcAddress)
     End Sub
 
     Private Sub ConfigMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ConfigMenuItem.Click
@@ -625,7 +625,7 @@ Public Class frmInitSpaTag
 
             Dim sOrigLocation As String = SettingsModule.Settings.LocationString
 
-            Dim result As DialogResult = frmCfg.ShowDialog()
+            frmCfg.ShowDialog()
 
             ' The host link is restarted only when the location string changed in the dialog.
             If SettingsModule.Settings.LocationString <> sOrigLocation Then

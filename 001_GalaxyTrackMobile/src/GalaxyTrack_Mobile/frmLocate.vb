@@ -9,11 +9,11 @@ Public Class frmLocate
     Private m_AudioController As Symbol.Audio.Controller
     Private m_reader As RFIDReader
     Private m_CoreController As RenleTro.GalaxyTrack.IxreLia.Core.CoreControl
-    Private m_LookupOnly As Boolean = False
+    Private m_IsLocating As Boolean = False
     Private m_LastSerialNumber As String = Nothing
     Private m_FormValidator As RenleTro.Windows.Forms.FormValidator
     Private m_TagTimeoutTimer As System.Threading.Timer
-    Private m_LastRSSI As Integer = -1
+    Private m_LastBeepPeriod As Integer = -1
 
     Public Sub New(ByVal HostCtrl As RenleTro.GalaxyTrack.IxreLia.Core.CoreControl)
         InitializeComponent()
@@ -138,33 +138,33 @@ End Sub
 
 Private Sub btnLocate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LocateButton.Click
 
-    ' m_LookupOnly is the toggle. False means the button starts locating and True means it stops.
+    ' m_IsLocating is the toggle. False means the button starts locating and True means it stops.
     ' It is set only after Perform returns.
-    If Not m_LookupOnly Then
+    If Not m_IsLocating Then
         ' ok, here we go, show the tag status
         TagStatusLabel.Text = "Locating Spa..."
         TagStatusLabel.Refresh()
 
-        Dim m_TagLookupReply As RenleTro.GalaxyTrack.IxreLia.Core.TagLookupReply = Nothing
+        Dim lookupReply As RenleTro.GalaxyTrack.IxreLia.Core.TagLookupReply = Nothing
 
-        If m_CoreController.LookupEPCDataBySerialNumber(SerialTextBox.Text, m_TagLookupReply) Then
+        If m_CoreController.LookupEPCDataBySerialNumber(SerialTextBox.Text, lookupReply) Then
 
 
-            Dim filter = RenleTro.GalaxyTrack.IxreLia.BRIREZO96.TryConvertTagHexToBRIREZO96(m_TagLookupReply.EPCData)
+            Dim spaTag = RenleTro.GalaxyTrack.IxreLia.BRIREZO96.TryConvertTagHexToBRIREZO96(lookupReply.EPCData)
 
-            Dim sHexString = filter.GetHexString()
+            Dim sHexString = spaTag.GetHexString()
 
-            TagStatusLabel.Text = "Locating Spa: " & filter.GetDisplayString() & "..."
+            TagStatusLabel.Text = "Locating Spa: " & spaTag.GetDisplayString() & "..."
             LocateButton.Text = "Stop"
 
-            Dim iAnt() As UShort = {CUShort(1)}
+            Dim iAnt() As UShort = {1}
             Dim oqs() As Symbol.RFID3.OPERATION_QUALIFER = {Symbol.RFID3.OPERATION_QUALIFER.C1G2_OPERATION}
             Dim antennaSettings = New Symbol.RFID3.AntennaInfo(iAnt, oqs)
 
             m_reader.Actions.TagLocationing.Perform(sHexString, antennaSettings)
-            m_LookupOnly = True
+            m_IsLocating = True
         Else
-            TagStatusLabel.Text = m_TagLookupReply.ErrMsg
+            TagStatusLabel.Text = lookupReply.ErrMsg
             SerialTextBox.SelectAll()
             SerialTextBox.Focus()
         End If
@@ -172,11 +172,11 @@ Private Sub btnLocate_Click(ByVal sender As System.Object, ByVal e As System.Eve
         TagStatusLabel.Text = Nothing
         m_reader.Actions.TagLocationing.Stop()
         LocateButton.Text = "Locate"
-        m_LookupOnly = False
+        m_IsLocating = False
         TagProximityBar.Value = 100
         ' This restores the idle 4 second beep after locating stops.
         m_TagTimeoutTimer.Change(0, 4000)
-        m_LastRSSI = -1
+        m_LastBeepPeriod = -1
         SerialTextBox.SelectAll()
         SerialTextBox.Focus()
 
@@ -234,34 +234,34 @@ Private Sub m_reader_ReadNotify(ByVal sender As Object, ByVal args As Symbol.RFI
                 ' ticks only after location reads stop arriving.
                 TagTimeoutTimer.Enabled = False
 
-                Dim nNewVal As Short = tagData(i).LocationInfo.RelativeDistance
-                Dim percentInBuffer As Integer = 0
+                Dim distance As Short = tagData(i).LocationInfo.RelativeDistance
+                Dim beepPeriodSeconds As Integer = 0
 
-                TagProximityBar.Value = nNewVal
+                TagProximityBar.Value = distance
                 ' Integer division makes the beep period in seconds 8 for a distance of 0 to
                 ' 6, e.g. 5 \ 7 = 0 gives 8. Any distance of 7 or more gives 0 or less, e.g. 50 \
                 ' 7 = 7 gives -48, and the next check clamps that to 1.
-                percentInBuffer = 8 - (nNewVal \ 7) * 8
+                beepPeriodSeconds = 8 - (distance \ 7) * 8
 
                 ' A relative distance of 0 slows the beep to every 6 seconds instead of using the
                 ' computed period. It is cached as 0, which no computed period takes.
-                If nNewVal = 0 Then
-                    If m_LastRSSI <> 0 Then
-                        m_LastRSSI = 0
+                If distance = 0 Then
+                    If m_LastBeepPeriod <> 0 Then
+                        m_LastBeepPeriod = 0
                         m_TagTimeoutTimer.Change(0, 6000)
                     End If
                 Else
 
-                    If percentInBuffer < 1 Then
-                        percentInBuffer = 1
+                    If beepPeriodSeconds < 1 Then
+                        beepPeriodSeconds = 1
                     End If
 
                     ' Change with a due time of 0 beeps at once and restarts the period, so it is
                     ' called only when the period differs. Otherwise every read would restart the
-                    ' beep. m_LastRSSI is -1 while the idle period runs.
-                    If m_LastRSSI <> percentInBuffer Then
-                        m_LastRSSI = percentInBuffer
-                        m_TagTimeoutTimer.Change(0, percentInBuffer * 1000)
+                    ' beep. m_LastBeepPeriod is -1 while the idle period runs.
+                    If m_LastBeepPeriod <> beepPeriodSeconds Then
+                        m_LastBeepPeriod = beepPeriodSeconds
+                        m_TagTimeoutTimer.Change(0, beepPeriodSeconds * 1000)
                     End If
 
                 End If
@@ -314,8 +314,8 @@ End Sub
     Private Sub tmrTagTimeout_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TagTimeoutTimer.Tick
         TagTimeoutTimer.Enabled = False
 
-        Dim changed = m_TagTimeoutTimer.Change(0, 4000)
-        m_LastRSSI = -1
+        m_TagTimeoutTimer.Change(0, 4000)
+        m_LastBeepPeriod = -1
         TagProximityBar.Value = 100
     End Sub
 
