@@ -29,7 +29,7 @@ Namespace GalaxyTrack_Mobile
         ''' </summary>
         Shared Sub New()
             If Not Directory.Exists(DataDirectory) Then
-                Dim dir As DirectoryInfo = Directory.CreateDirectory(DataDirectory)
+                Directory.CreateDirectory(DataDirectory)
             End If
 
         End Sub
@@ -78,25 +78,25 @@ Namespace GalaxyTrack_Mobile
                         "   VALUES (@InventoryId ,@SerialNumber ,@Location, " & _
                         "       @Quantity, @ModelNumber, @ScanTimestamp, @SentTimestamp)"
 
-                    Dim pInvId As SqlCeParameter = cmdInsert.Parameters.AddWithValue( _
+                    cmdInsert.Parameters.AddWithValue( _
                         "@InventoryId", InvObs.InventoryId)
 
-                    Dim pSerialNum As SqlCeParameter = cmdInsert.Parameters.AddWithValue( _
+                    cmdInsert.Parameters.AddWithValue( _
                         "@SerialNumber", InvObs.SerialNumber)
 
-                    Dim pLocation As SqlCeParameter = cmdInsert.Parameters.AddWithValue( _
+                    cmdInsert.Parameters.AddWithValue( _
                         "@Location", InvObs.Location)
 
-                    Dim pQuantity As SqlCeParameter = cmdInsert.Parameters.AddWithValue( _
+                    cmdInsert.Parameters.AddWithValue( _
                         "@Quantity", InvObs.Quantity)
 
                     ' Every insert stores a null ModelNumber, so reads return "" for it.
                     cmdInsert.Parameters.AddWithValue("@ModelNumber", DBNull.Value)
 
-                    Dim pScanTime As SqlCeParameter = cmdInsert.Parameters.AddWithValue( _
+                    cmdInsert.Parameters.AddWithValue( _
                         "@ScanTimestamp", InvObs.ScanTimestamp)
 
-                    Dim pSentTime As SqlCeParameter = cmdInsert.Parameters.AddWithValue( _
+                    cmdInsert.Parameters.AddWithValue( _
                         "@SentTimestamp", DBNull.Value)
 
                     ' This succeeds only when exactly one row was inserted.
@@ -128,7 +128,7 @@ Namespace GalaxyTrack_Mobile
                     cmdUpdateSentTime.CommandText = "UPDATE InventoryObservation " & _
                         "   SET SentTimestamp = @SentTimestamp" & _
                         "   WHERE Identkey = @Identkey"
-                    Dim pSentTimestamp As SqlCeParameter = cmdUpdateSentTime.Parameters.AddWithValue( _
+                    cmdUpdateSentTime.Parameters.AddWithValue( _
                         "@SentTimestamp", d)
                     cmdUpdateSentTime.Parameters.AddWithValue("@Identkey", IdentKey)
                     ' An Identkey that matches no row returns False.
@@ -243,7 +243,7 @@ Namespace GalaxyTrack_Mobile
                     ' corrupted.  Back it up, delete the original, and re-create
                     Close()
                     BackupDatabase()
-                    Dim created As Boolean = CreateDatabase(mDbFilepath, mDbConnectionString)
+                    CreateDatabase(mDbFilepath, mDbConnectionString)
                     mOpenAttempts = 0
                     Return False
                 Else
@@ -291,7 +291,7 @@ Namespace GalaxyTrack_Mobile
                 ' Be sure our db-directory exists on the current platform:
                 Dim dir As String = Path.GetDirectoryName(DataSource)
                 If Not Directory.Exists(dir) Then
-                    Dim dirInfo As DirectoryInfo = Directory.CreateDirectory(dir)
+                    Directory.CreateDirectory(dir)
                 End If
 
                 ' The existing file is deleted because SqlCeEngine.CreateDatabase fails when the
@@ -312,7 +312,7 @@ Namespace GalaxyTrack_Mobile
                         ' The whole table schema comes from a single resource string run as one
                         ' command.
                         cmdCreateTable.CommandText = My.Resources.CreateTableSchema
-                        Dim nRowCount As Integer = cmdCreateTable.ExecuteNonQuery()
+                        cmdCreateTable.ExecuteNonQuery()
                         conn.Close()
                         ' True is returned only after the schema command has run. Any failure is
                         ' logged and returns False.

@@ -43,28 +43,28 @@ Public Class frmConfig
         ' Checks run in order and stop at the first failure, so only one message shows per close
         ' attempt.
         If validator.IsControlValid(InventoryPowerBox) = False Then
-            Dim result As DialogResult = MessageBox.Show("The inventory power level is not valid.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            MessageBox.Show("The inventory power level is not valid.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             InventoryPowerBox.SelectAll()
-            Dim focused As Boolean = InventoryPowerBox.Focus()
+            InventoryPowerBox.Focus()
             Return False
         End If
 
         If validator.IsControlValid(InitPowerBox) = False Then
-            Dim result As DialogResult = MessageBox.Show("The initialize power level is not valid.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            MessageBox.Show("The initialize power level is not valid.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             InitPowerBox.SelectAll()
             InitPowerBox.Focus()
             Return False
         End If
 
         If validator.IsControlValid(HostIpBox) = False Then
-            Dim result As DialogResult = MessageBox.Show("The server IP address is not valid.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            MessageBox.Show("The server IP address is not valid.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             HostIpBox.SelectAll()
-            Dim focused As Boolean = HostIpBox.Focus()
+            HostIpBox.Focus()
             Return False
         End If
 
         If Not (Ant1CheckBox.Checked Or Ant2CheckBox.Checked) Then
-            Dim result As DialogResult = MessageBox.Show("At least one antenna must be enabled.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            MessageBox.Show("At least one antenna must be enabled.", "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             Return False
         End If
 

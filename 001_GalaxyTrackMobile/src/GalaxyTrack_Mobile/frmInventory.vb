@@ -151,7 +151,7 @@ Partial Public Class frmInventory
         If Me.rfidReader IsNot Nothing Then
             ' This waits up to 2000 ms for the reader to shut down before the event handlers are
             ' removed.
-            Dim result As Boolean = Me.rfidReader.ShutdownWithWait(2000)
+            Me.rfidReader.ShutdownWithWait(2000)
             ' De-registration of Event Handler.
             RemoveHandler rfidReader.ConnectionStatusChanged, AddressOf ConnectionStatusChanged
             RemoveHandler rfidReader.RFIDTagsRead, AddressOf RFIDTagsRead
@@ -314,7 +314,7 @@ Partial Public Class frmInventory
 
                     ' The observation is sent before the tag is added to TagList. If this call
                     ' throws, the tag is not recorded, so a later read will try again.
-                    Dim success As Boolean = InvObsMonitor.LogInventoryObservation(oInvObs)
+                    InvObsMonitor.LogInventoryObservation(oInvObs)
 
                     'Add to Location Dictionary
                     CurrentLocationInventory.TagList.Add(CStr(MSTag.UniqueId), oTagLoc)
@@ -376,7 +376,7 @@ Partial Public Class frmInventory
         Dim frm As New frmConfig
         Try
             Dim origContext As String = SettingsModule.Settings.Context
-            Dim result As DialogResult = frm.ShowDialog()
+            frm.ShowDialog()
             ' Force a restart for successful login change.
             ' If login has changed, then these two strings will be different.
             If SettingsModule.Settings.Context <> origContext Then

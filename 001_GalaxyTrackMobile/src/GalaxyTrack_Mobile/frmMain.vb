@@ -108,13 +108,13 @@ Public Class frmMain
 
     Private Sub btnLocateSpa_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LocateSpaButton.Click
         Using dlg As New frmLocate(coreCtl)
-            Dim dlgResult = dlg.ShowDialog()
+            dlg.ShowDialog()
         End Using
     End Sub
 
     Private Sub mnuConfig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfigMenuItem.Click
         Using dlg As New frmConfig()
-            Dim dlgResult = dlg.ShowDialog()
+            dlg.ShowDialog()
         End Using
     End Sub
 
@@ -130,7 +130,7 @@ Public Class frmMain
 
     Private Sub TRAN_OnAuthChanged(ByVal sender As Object, ByVal ar As CoreAuthResponse)
         If Me.InvokeRequired Then
-            Dim result As IAsyncResult = Me.BeginInvoke(New CoreControl.AuthenticationChangedDelegate(AddressOf TRAN_OnAuthChanged), New Object() {sender, ar})
+            Me.BeginInvoke(New CoreControl.AuthenticationChangedDelegate(AddressOf TRAN_OnAuthChanged), New Object() {sender, ar})
         Else
             ManageDisplay()
         End If
@@ -138,7 +138,7 @@ Public Class frmMain
 
     Private Sub TRAN_OnTagSent(ByVal sender As Object, ByVal tagCount As Integer)
         If Me.InvokeRequired Then
-            Dim result As IAsyncResult = Me.BeginInvoke(New CoreControl.TagObservationSentDelegate(AddressOf TRAN_OnTagSent), New Object() {sender, tagCount})
+            Me.BeginInvoke(New CoreControl.TagObservationSentDelegate(AddressOf TRAN_OnTagSent), New Object() {sender, tagCount})
         Else
             ManageDisplay()
         End If
