@@ -17,7 +17,7 @@ Public Class frmMain
     End Sub
 
     Public Shared Sub Main()
-        System.Windows.Forms.Application.Run(StartupHost.Forms.MainForm)
+        System.Windows.Forms.Application.Run(My.Forms.frmMain)
     End Sub
 
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
