@@ -16,9 +16,8 @@ Namespace GalaxyTrack_Mobile
 
         Public ReadOnly Property CanProcessSpaTags() As Boolean
             Get
-                ' Comparing with (0 <> 0), which is False, makes this True only when a location is
-                ' set, the opposite of CanProcessLocation.
-                Return String.IsNullOrEmpty(CurrentLocation) = (0 <> 0)  'False
+                ' True only when a location is set, the opposite of CanProcessLocation.
+                Return Not String.IsNullOrEmpty(CurrentLocation)
             End Get
         End Property
 

@@ -1,7 +1,6 @@
 Imports RenleTro.Logger
 Imports Symbol.ResourceCoordination
 
-Imports RenleTro.RFID.Interfaces
 Imports RenleTro.GalaxyTrack.IxreLia
 Imports RenleTro.GalaxyTrack.IxreLia.Core
 Imports RenleTro.Cfg

@@ -20,20 +20,20 @@ Friend Module PersistenceHelpers
     Public Function BitsToString(ByVal bits() As Boolean) As String
         Dim result As String = ""
         For Each bit As Boolean In bits
-            ' True is written as character &H31 and False as &H30.
-            result += CChar(IIf(bit, ChrW(CInt(&H31)), ChrW(CInt(&H30))))
+            ' True is written as "1" and False as "0".
+            result += If(bit, "1"c, "0"c)
         Next bit
         Return result
     End Function
 
     Public Function StringToBits(ByVal text As String) As Boolean()
-        Dim bits As Boolean() = New Boolean(CInt(&HF)) {}
+        Dim bits As Boolean() = New Boolean(15) {}
         ' Positions past the text stay False, and characters past index 15 are ignored.
-        For index As Integer = CInt(&H0) To text.Length - CInt(&H1) Step CInt(&H1)
+        For index As Integer = 0 To text.Length - 1
             If index >= bits.Length Then
                 Exit For
             End If
-            bits(index) = text(index) = ChrW(CInt(&H31))
+            bits(index) = text(index) = "1"c
         Next index
         Return bits
     End Function
