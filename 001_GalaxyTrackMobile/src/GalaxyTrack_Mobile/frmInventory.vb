@@ -21,7 +21,7 @@ Partial Public Class frmInventory
     ' Reader Stuff.
     Private TriggerConfig As Trigger
 
-    Private appIsRunning As Boolean = False
+    Private isReading As Boolean = False
 
     Dim AvailableLocations As List(Of String)
 
@@ -54,7 +54,6 @@ Partial Public Class frmInventory
 
         ' Reader Stuff.
         ' Get trigger for reader #1.
-        Dim tl As ArrayList = New ArrayList
         ' Open digital interfaces, if any.
         TriggerConfig = New Trigger(TriggerDevice.AvailableTriggers(0))
 
@@ -118,7 +117,7 @@ Partial Public Class frmInventory
             InvObsMonitor.Shutdown()
         End If
 
-        appIsRunning = False
+        isReading = False
     End Sub
 
     ' This is helper function that creates a new reader and sets the parameters.
@@ -183,7 +182,7 @@ Partial Public Class frmInventory
             Case TriggerState.Pressed
                 ' RFIDTagsRead drops every report while this flag is False, so only tags read
                 ' while the trigger is held are counted.
-                appIsRunning = True
+                isReading = True
                 ConfigMenuItem.Enabled = False
                 ReaderStatusLabel.BackColor = System.Drawing.Color.LimeGreen
 
@@ -210,7 +209,7 @@ Partial Public Class frmInventory
 
                 ConfigMenuItem.Enabled = True
                 ReaderStatusLabel.BackColor = System.Drawing.Color.DarkGreen
-                appIsRunning = False
+                isReading = False
         End Select
     End Sub
 #End Region
@@ -253,7 +252,7 @@ Partial Public Class frmInventory
 
             If TagList IsNot Nothing Then
                 ' Reports that arrive after release or after Finish are discarded.
-                If TagList.Count > 0 AndAlso appIsRunning = True Then
+                If TagList.Count > 0 AndAlso isReading Then
                     LogTags(TagList)
                 End If
             End If
@@ -292,8 +291,6 @@ Partial Public Class frmInventory
     ''' </summary>
     Private Sub LogTags(ByVal TagList As List(Of LLRPControl.TagActivity))
         Dim MSTag As RenleTro.GalaxyTrack.IxreLia.BRIREZO96
-        Dim TagDescString As String = Nothing
-        Dim Temp As String = Nothing
         Dim RowIndex As Int32
 
 
@@ -357,7 +354,7 @@ Partial Public Class frmInventory
 
         Call rfidReader.StopReadTag()
         ReaderStatusLabel.BackColor = System.Drawing.Color.DarkGreen
-        appIsRunning = False
+        isReading = False
         FinishMenuItem.Enabled = False
         'Loc tracking list resetting each time they finish
         CurrentLocationInventory = New LocationInventory()
