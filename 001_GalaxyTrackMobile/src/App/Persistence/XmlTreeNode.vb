@@ -109,54 +109,53 @@ Friend NotInheritable Class XmlTreeNode
     ''' are handled, so text, CDATA and comments are dropped.
     ''' </summary>
     Friend Shared Function ParseXml(ByVal reader As XmlReader) As XmlTreeNode
-        Dim e As ArrayList = New ArrayList()
-        Dim k As Integer = e.Add(New XmlTreeNode())
-        Dim g As Boolean
-        Dim h As XmlTreeNode
-        Dim i As XmlTreeNode
-        Dim j As Integer
+        Dim openNodes As ArrayList = New ArrayList()
+        openNodes.Add(New XmlTreeNode())
+        Dim isEmptyElement As Boolean
+        Dim node As XmlTreeNode
+        Dim parent As XmlTreeNode
         While reader.Read()
             Select Case reader.NodeType
                 Case XmlNodeType.Element
                     ' Read before moving onto the attributes, because once the reader sits on an
                     ' attribute it no longer reports the element's state.
-                    g = reader.IsEmptyElement
-                    h = New XmlTreeNode
-                    h.ElementName = reader.Name
+                    isEmptyElement = reader.IsEmptyElement
+                    node = New XmlTreeNode
+                    node.ElementName = reader.Name
                     ' Get the attributes if any...
                     If (reader.HasAttributes) Then
                         ' Attributes are keyed by local name, so prefixes are lost, and two
                         ' attributes with the same local name make Hashtable.Add throw.
-                        Dim q As Boolean = reader.MoveToFirstAttribute()
+                        reader.MoveToFirstAttribute()
 
                         ' The first attribute.
-                        h.AttributeMap.Add(reader.LocalName, reader.Value)
+                        node.AttributeMap.Add(reader.LocalName, reader.Value)
                         ' Other attributes...
                         While reader.MoveToNextAttribute()
-                            h.AttributeMap.Add(reader.LocalName, reader.Value)
+                            node.AttributeMap.Add(reader.LocalName, reader.Value)
                         End While
                     End If
 
                     ' The current node is the last node on which we read.
-                    i = TryCast(e(e.Count - 1), XmlTreeNode)
+                    parent = TryCast(openNodes(openNodes.Count - 1), XmlTreeNode)
                     ' The new node is always attached to the innermost open element, which is the
                     ' top of the stack.
-                    j = i.ChildNodes.Add(h)
+                    parent.ChildNodes.Add(node)
                     ' An empty element such as <b/> produces no EndElement, so it must not be
                     ' pushed; pushing it would make the next EndElement pop the wrong node.
-                    If (Not g) Then
-                        j = e.Add(h)
+                    If (Not isEmptyElement) Then
+                        openNodes.Add(node)
                     End If
                 Case XmlNodeType.EndElement
                     ' Pops the element that has just closed. The synthetic root at index 0 is
                     ' never matched by an EndElement.
-                    e.RemoveAt(e.Count - 1)
+                    openNodes.RemoveAt(openNodes.Count - 1)
             End Select
 
         End While
 
         ' Index 0 is the synthetic root, which stays at the bottom of the stack.
-        Return TryCast(e(0), XmlTreeNode)
+        Return TryCast(openNodes(0), XmlTreeNode)
     End Function
 
     ''' <summary>
@@ -165,20 +164,20 @@ Friend NotInheritable Class XmlTreeNode
     ''' </summary>
     Friend Function FindChildren(name As String) As ArrayList
 
-        Dim e As ArrayList = New ArrayList()
+        Dim matches As ArrayList = New ArrayList()
         If (Children Is Nothing) Then
-            Return e
+            Return matches
         End If
 
-        Dim g As XmlTreeNode
+        Dim child As XmlTreeNode
 
-        For Each g In Children
-            If (g.ElementName = name) Then
-                Dim k As Integer = e.Add(g)
+        For Each child In Children
+            If (child.ElementName = name) Then
+                matches.Add(child)
             End If
-        Next g
+        Next child
 
-        Return e
+        Return matches
 
     End Function
 
@@ -188,58 +187,58 @@ Friend NotInheritable Class XmlTreeNode
     ''' the device locale.
     ''' </summary>
     Friend Function GetAttributeValue(name As String, defaultValue As Integer) As Integer
-        Dim e As Integer = defaultValue
+        Dim value As Integer = defaultValue
 
         Try
             If (Attributes IsNot Nothing) Then
-                Dim g As Object
+                Dim text As Object
 
-                g = Attributes(name)
-                If (g IsNot Nothing) Then
-                    e = Integer.Parse(DirectCast(g, String), CultureInfo.InvariantCulture.NumberFormat)
+                text = Attributes(name)
+                If (text IsNot Nothing) Then
+                    value = Integer.Parse(DirectCast(text, String), CultureInfo.InvariantCulture.NumberFormat)
                 End If
             End If
         Catch
         End Try
 
-        Return e
+        Return value
     End Function
 
     Friend Function GetAttributeValue(name As String, defaultValue As Long) As Long
-        Dim e As Long = defaultValue
+        Dim value As Long = defaultValue
 
         Try
             If (Attributes IsNot Nothing) Then
-                Dim g As Object
+                Dim text As Object
 
-                g = Attributes(name)
-                If (g IsNot Nothing) Then
-                    e = Long.Parse(DirectCast(g, String), NumberStyles.Integer, CultureInfo.InvariantCulture.NumberFormat)
+                text = Attributes(name)
+                If (text IsNot Nothing) Then
+                    value = Long.Parse(DirectCast(text, String), NumberStyles.Integer, CultureInfo.InvariantCulture.NumberFormat)
                 End If
             End If
         Catch
         End Try
 
-        Return e
+        Return value
     End Function
 
     Friend Function GetAttributeValue(name As String, defaultValue As Single) As Single
-        Dim e As Single = defaultValue
+        Dim value As Single = defaultValue
 
         Try
             If (Attributes IsNot Nothing) Then
-                Dim g As Object
+                Dim text As Object
 
-                g = Attributes(name)
-                If (g IsNot Nothing) Then
+                text = Attributes(name)
+                If (text IsNot Nothing) Then
                     ' The decimal separator must be '.'; "1.5" gives 1.5 on every locale.
-                    e = Single.Parse(DirectCast(g, String), CultureInfo.InvariantCulture.NumberFormat)
+                    value = Single.Parse(DirectCast(text, String), CultureInfo.InvariantCulture.NumberFormat)
                 End If
             End If
         Catch
         End Try
 
-        Return e
+        Return value
     End Function
 
     ''' <summary>
@@ -247,42 +246,42 @@ Friend NotInheritable Class XmlTreeNode
     ''' outside the DateTime range throws inside the Try, so the default is returned.
     ''' </summary>
     Friend Function GetAttributeValue(name As String, defaultValue As DateTime) As DateTime
-        Dim e As DateTime = defaultValue
+        Dim value As DateTime = defaultValue
 
         Try
             If (Attributes IsNot Nothing) Then
-                Dim g As Object
-                g = Attributes(name)
+                Dim text As Object
+                text = Attributes(name)
 
-                If (g IsNot Nothing) Then
-                    Dim h As Long = Long.Parse(DirectCast(g, String), NumberStyles.Integer, CultureInfo.InvariantCulture.NumberFormat)
-                    e = New DateTime(h)
+                If (text IsNot Nothing) Then
+                    Dim ticks As Long = Long.Parse(DirectCast(text, String), NumberStyles.Integer, CultureInfo.InvariantCulture.NumberFormat)
+                    value = New DateTime(ticks)
                 End If
             End If
         Catch
         End Try
 
-        Return e
+        Return value
     End Function
 
     Friend Function GetAttributeValue(name As String, defaultValue As Boolean) As Boolean
-        Dim e As Boolean = defaultValue
+        Dim value As Boolean = defaultValue
 
         Try
             If (Attributes IsNot Nothing) Then
-                Dim g As Object
+                Dim text As Object
 
-                g = Attributes(name)
-                If (g IsNot Nothing) Then
+                text = Attributes(name)
+                If (text IsNot Nothing) Then
                     ' Accepts "True" or "False" in any letter case; values such as "1" or "yes"
                     ' fall back to the default.
-                    e = Boolean.Parse(DirectCast(g, String))
+                    value = Boolean.Parse(DirectCast(text, String))
                 End If
             End If
         Catch
         End Try
 
-        Return e
+        Return value
     End Function
 
     ''' <summary>
@@ -290,21 +289,21 @@ Friend NotInheritable Class XmlTreeNode
     ''' rather than defaultValue.
     ''' </summary>
     Friend Function GetAttributeValue(name As String, defaultValue As String) As String
-        Dim e As String = defaultValue
+        Dim value As String = defaultValue
 
         Try
             If (Attributes IsNot Nothing) Then
-                Dim g As Object
+                Dim text As Object
 
-                g = Attributes(name)
-                If (g IsNot Nothing) Then
-                    e = DirectCast(g, String)
+                text = Attributes(name)
+                If (text IsNot Nothing) Then
+                    value = DirectCast(text, String)
                 End If
             End If
         Catch
         End Try
 
-        Return e
+        Return value
     End Function
 #End Region
 
