@@ -200,7 +200,10 @@ Namespace Symbol.RFID3
             Dim lines() As String
             Try
                 If Not File.Exists(path) Then Return
-                lines = File.ReadAllLines(path)
+                ' Read with write sharing, so a tag placed in the field while a read runs does not fail.
+                Using reader As New StreamReader(New FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                    lines = reader.ReadToEnd().Split(New Char() {ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+                End Using
             Catch ex As IOException
                 Return
             End Try
